@@ -226,16 +226,21 @@ GValError:
 #Region "Excute utms.exe"
     ''' <summary>
     ''' Starts the program with WorkingDir as its current directory and blocks until it exits, so
-    ''' the next step sees its output files. On .NET Framework, ProcessStartInfo uses the shell by
-    ''' default, which lets .bat files be started directly and makes WindowStyle take effect.
+    ''' the next step sees its output files. A .bat file is run through cmd.exe /c, as Windows runs
+    ''' it. On .NET Framework, ProcessStartInfo uses the shell by default, so WindowStyle takes effect.
     ''' Failures only show a message, so callers carry on as if the program had run.
     ''' </summary>
     Public Sub ExcuteExe(ByVal WorkingDir As String, ByVal ExeName As String, ByVal InputFile As String, ByVal HideWin As Boolean)
         Try
             Dim mProcessInfo As New ProcessStartInfo
             mProcessInfo.FileName = ExeName
-            mProcessInfo.WorkingDirectory = WorkingDir
+            ' The full path drops the trailing backslash, which a child process cannot start in on Mono.
+            mProcessInfo.WorkingDirectory = IO.Path.GetFullPath(WorkingDir)
             mProcessInfo.Arguments = InputFile
+            If ExeName.EndsWith(".bat") Then
+                mProcessInfo.FileName = "cmd.exe"
+                mProcessInfo.Arguments = "/c " + ExeName + " " + InputFile
+            End If
             If HideWin = True Then
                 mProcessInfo.WindowStyle = ProcessWindowStyle.Hidden
             End If
@@ -458,7 +463,7 @@ GValError:
                     ' Single values joined with & are formatted with the current culture, so the
                     ' decimal separator follows the regional settings.
                     PrjWriter.WriteLine("Length = " & Drain)
-                    PrjWriter.WriteLine("PrSystem.IO.File {")
+                    PrjWriter.WriteLine("Profile {")
                     PrjWriter.WriteLine("   File = chan_" + CellStatus + ".slp")
                     PrjWriter.WriteLine("}")
                     PrjWriter.WriteLine("Climate {")
@@ -811,7 +816,15 @@ ChCSubError:
             If System.IO.File.Exists(WorkingDir + "absFLoss.asc") Or System.IO.File.Exists(WorkingDir + "absLoss.asc") Then
                 MsgBox("All layer names must be different. Max of 13 characters!")
 
+                ' The tolerable value and unit flag come from newtvalue.txt when the add-in left one
+                ' for a rerun; otherwise T is 1 in metric units.
                 Dim I As Single = 1
+                Dim UseEng As String = "False"
+                If System.IO.File.Exists(WorkingDir + "newtvalue.txt") Then
+                    Dim NewT() As String = System.IO.File.ReadAllLines(WorkingDir + "newtvalue.txt")
+                    I = NewT(0)
+                    UseEng = NewT(1)
+                End If
 
                 Dim BasicName As String
                 Dim FlowPath As String
@@ -859,9 +872,7 @@ ChCSubError:
                         Msg = "File exists." + ControlChars.NewLine + "Please specify a different name for the Onsite Assessment."
                     Loop
 
-                    ' Classification uses a tolerance of 1 with no unit conversion; False is
-                    ' passed as the text "False".
-                    ConvertToTValue(DNEfile, FlowPath, I, False)
+                    ConvertToTValue(DNEfile, FlowPath, I, UseEng)
                     BasicName = WorkingDir + "Reports\" + DumName + "_summary.txt"
                     AddTitle = WorkingDir + "summary.txt"
                     ' The onsite summary is a straight copy of summary.txt under the chosen name.
@@ -896,7 +907,7 @@ ChCSubError:
                         Msg = "File exists." + ControlChars.NewLine + "Please specify a different name for the Offsite Assessment."
                     Loop
 
-                    ConvertToTValue(DNEfile, FlowPath, I, False)
+                    ConvertToTValue(DNEfile, FlowPath, I, UseEng)
                     FlowPath = WorkingDir + "ww2output.txt"
 
                     If System.IO.File.Exists(FlowPath) Then
@@ -993,7 +1004,8 @@ ChCSubError:
             ' one.
             DumString = WorkingDir.Remove(WorkingDir.Length - 1, 1)
             mProcessInfo.WorkingDirectory = DumString
-            mProcessInfo.FileName = "network.bat"
+            mProcessInfo.FileName = "cmd.exe"
+            mProcessInfo.Arguments = "/c network.bat"
             Dim myprocess As System.Diagnostics.Process = System.Diagnostics.Process.Start(mProcessInfo)
             myprocess.WaitForExit()
         Catch ex As Exception

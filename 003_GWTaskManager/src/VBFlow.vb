@@ -1,5 +1,45 @@
 Public Class VBFlow
     '================================================================================
+    'SUB: StartConversion
+    'PURPOSE: Read the TOPAZ grids of WorkingDir and write the flow subcatchments to NHillNum.SGZ
+    '================================================================================
+    Public Sub StartConversion(ByVal WorkingDir As String)
+        '================================================================================
+        'INPUT: WorkingDir = project folder ending with a backslash, holding flovec.arc (flow
+        '       vectors), netful.arc (network) and subwta.arc (subcatchments)
+        'OUTPUT: NHillNum.SGZ under the six header lines of subwta.arc
+        '================================================================================
+        Dim X As Integer
+        Dim Y As Integer
+        Dim SubwtaFile As IO.StreamReader = IO.File.OpenText(WorkingDir + "subwta.arc")
+        Dim SixLines() As String = FirstSixLines(SubwtaFile, X, Y)
+        Dim Boundary(Y, X) As Integer
+        CopyGRID(Boundary, SubwtaFile, False)
+        SubwtaFile.Close()
+        Dim FlowVectors(Y, X) As Integer
+        Dim FlowFile As IO.StreamReader = IO.File.OpenText(WorkingDir + "flovec.arc")
+        CopyGRID(FlowVectors, FlowFile)
+        FlowFile.Close()
+        Dim Network(Y, X) As Integer
+        Dim NetworkFile As IO.StreamReader = IO.File.OpenText(WorkingDir + "netful.arc")
+        CopyGRID(Network, NetworkFile)
+        NetworkFile.Close()
+
+        'GRID holds the subcatchment id on channel cells and 0 elsewhere; Boundary becomes 1 inside
+        Dim GRID(Y, X) As Integer
+        For i = 0 To Y
+            For j = 0 To X
+                If Network(i, j) = 1 Then GRID(i, j) = Boundary(i, j)
+                If Boundary(i, j) <> 0 Then Boundary(i, j) = 1
+            Next
+        Next
+        CreateFlowCatchment(GRID, FlowVectors, Network, Boundary, Y, X)
+
+        Dim OutFile As IO.StreamWriter = IO.File.CreateText(WorkingDir + "NHillNum.SGZ")
+        writeGRID(GRID, SixLines, OutFile, Y, X)
+        OutFile.Close()
+    End Sub
+    '================================================================================
     'FUNCTION: GetDecValues
     'PURPOSE: Function returns an array of Decimal values from a record or delimited
     '             text line

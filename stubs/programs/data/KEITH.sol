@@ -1,0 +1,2 @@
+# Soil: Keith silt loam (stand-in soil file read by the WEPP stand-in)
+erosion factor = 1.0
