@@ -79,7 +79,7 @@ Public Class Project
             Finally
                 Directory.SetCurrentDirectory(saved)
             End Try
-            Assert.DoesNotContain(d.Seen, Function(s) s.Contains("Error code"))
+            Assert.False(d.Seen.Any(Function(s) s.Contains("Error code")), String.Join(vbLf, d.Seen))
             Return d.Seen
         End Using
     End Function
