@@ -126,7 +126,7 @@ namespace GeoWEPP
                         string[] commandCollection = { WorkingDirectory.WorkingDir + @"\", (NewRun)? "CreateNewRunSubCatch" : "CreateSubCatch", x.ToString(), y.ToString() };
                         modMiscProgs.RunGWTaskManager(commandCollection);
 
-                        modMiscProgs.DeleteFile(Path.Combine(WorkingDirectory.WorkingDir, "utm.bat"));                                   
+                        modMiscProgs.DeleteFile(Path.Combine(WorkingDirectory.WorkingDir, "utms.bat"));                                   
 
 
                         //Create the subcatchment polygon

@@ -76,11 +76,11 @@ namespace GeoWEPP.Modules
         {
             try
             {
-                // UseShellExecute keeps its default (true on .NET Framework), so the file name is
-                // resolved against the working directory.
+                // The program is named by its full path in exe_dir, which is also its working
+                // directory: Mono does not look for a relative name in the working directory.
                 ProcessStartInfo startInfo = new ProcessStartInfo();
                 startInfo.WorkingDirectory = exe_dir;
-                startInfo.FileName = exe_FileName;
+                startInfo.FileName = Path.Combine(exe_dir, exe_FileName);
                 startInfo.Arguments = exe_argument;
                 Process processTemp = Process.Start(startInfo);
                 // This waits on the UI thread, so ArcMap does not respond until the program
