@@ -57,7 +57,9 @@ namespace GEOWEPPInterface1
         public static void RunBatch(string batchFileName,string projectFolder)
         {
             ProcessStartInfo procStartInfo = new ProcessStartInfo();
-            procStartInfo.FileName = projectFolder+batchFileName;
+            // A batch file runs through the command interpreter, as Windows runs it.
+            procStartInfo.FileName = "cmd.exe";
+            procStartInfo.Arguments = "/c \"" + projectFolder + batchFileName + "\"";
             procStartInfo.UseShellExecute = false;
             Process proc = new Process();
             proc.StartInfo = procStartInfo;

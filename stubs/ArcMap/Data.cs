@@ -15,7 +15,7 @@ namespace ESRI.ArcGIS.Geodatabase
 {
     public enum esriDatasetType { esriDTRasterDataset }
 
-    public interface IRow { object get_Value(int index); object this[int index] { get; } }
+    public interface IRow { object get_Value(int index); object[] Value { get; } }
     public interface ITable { int RowCount(object queryFilter); int FindField(string name); IRow GetRow(int oid); }
     public interface IRaster { }
     public interface IRasterBand { void HasTable(out bool hasTable); ITable AttributeTable { get; } }
@@ -30,7 +30,7 @@ namespace ESRI.ArcGIS.Geodatabase
     {
         internal object[] Values = new object[0];
         public object get_Value(int index) { return Values[index]; }
-        public object this[int index] { get { return Values[index]; } }
+        public object[] Value { get { return Values; } }
     }
 }
 

@@ -163,6 +163,7 @@ namespace ESRI.ArcGIS.Framework
         bool Visible { get; set; }
         void SaveDocument(string saveAsPath);
         void SaveAsDocument(string saveAsPath, bool saveAsCopy);
+        void OpenDocument(string path);
         void Shutdown();
     }
 
@@ -183,6 +184,8 @@ namespace ESRI.ArcGIS.Framework
         }
 
         public void SaveAsDocument(string saveAsPath, bool saveAsCopy) { SaveDocument(saveAsPath); }
+
+        public void OpenDocument(string path) { MxDocument.Read(path); }
 
         public void Shutdown()
         {
