@@ -24,8 +24,8 @@ namespace GEOWEPPInterface1
             System.Windows.Forms.Button browse = new System.Windows.Forms.Button();
             System.Windows.Forms.Label label = new System.Windows.Forms.Label();
             label.Text = caption;
-            label.SetBounds(10, top + 3, 170, 20);
-            box.SetBounds(185, top, 300, 20);
+            label.SetBounds(10, top + 3, 200, 20);
+            box.SetBounds(215, top, 270, 20);
             browse.Text = "Browse";
             browse.Tag = box;
             browse.SetBounds(495, top - 1, 75, 23);
@@ -74,10 +74,10 @@ namespace GEOWEPPInterface1
             this.LandcovDescTxt = FileRow("Land-cover description (optional)", 160);
             this.LandcovDBTxt = FileRow("Land-cover database (optional)", 188);
             this.ProjectNameLabel.Text = "Project name";
-            this.ProjectNameLabel.SetBounds(10, 219, 170, 20);
-            this.ProjectNameTxt.SetBounds(185, 216, 300, 20);
+            this.ProjectNameLabel.SetBounds(10, 219, 200, 20);
+            this.ProjectNameTxt.SetBounds(215, 216, 270, 20);
             this.NewProjectBtn.Text = "Start New Project";
-            this.NewProjectBtn.SetBounds(185, 245, 150, 23);
+            this.NewProjectBtn.SetBounds(215, 245, 150, 23);
             this.NewProjectBtn.Click += new System.EventHandler(this.NewProjectBtn_Click);
             this.NewProjectGroup.Controls.Add(this.ProjectNameLabel);
             this.NewProjectGroup.Controls.Add(this.ProjectNameTxt);

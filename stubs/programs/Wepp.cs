@@ -1,6 +1,8 @@
 // Stand-in for WEPP (climport, topwepp2, topwepp4, weppwin), the erosion model and its GIS
 // interface programs, which are not to be had here.
-// topwepp2 reads cmd2.txt, the subcatchments, dem.asc and the management, soil and climate files,
+// topwepp2 reads cmd2.txt, the subcatchments, dem.asc and the management, soil and climate files
+// (a hill's management and soil come from the land-cover and soil grids cmd2.txt names, through
+// the project's landusedb.txt and soilsdb.txt "value|file" lines, where there are such files),
 // and writes weppshed.txt, topaz2wepp.txt, the hill and channel slope and project files, the loss
 // grids wepploss.arc (offsite) and weppfloss.arc (onsite) and the run reports. Soil loss follows
 // the DEM's slope (below a 4% gradient soil deposits: negative), scaled by the hill's management
@@ -113,6 +115,18 @@ class Wepp
         return 0;
     }
 
+    /// <summary>The file a database ("value|file" lines) gives for the value most of the hill's
+    /// cells hold in the grid cmd2.txt names; null without grid or database.</summary>
+    static string FromGrid(Dictionary<string, string> cmd, string key, string database, Grid sub, int id)
+    {
+        string grid = cmd.ContainsKey(key) ? Find(cmd[key]) : null, db = Find(database);
+        if (grid == null || db == null) return null;
+        Grid g = Grid.Read(grid);
+        string value = Enumerable.Range(0, g.Rows * g.Cols).Where(i => (int)sub.Z[i / g.Cols, i % g.Cols] == id)
+            .GroupBy(i => g.Z[i / g.Cols, i % g.Cols]).OrderByDescending(x => x.Count()).First().Key.ToString(Inv);
+        return File.ReadAllLines(db).Select(l => l.Split('|')).Where(f => f.Length == 2 && f[0] == value).Select(f => f[1].Trim()).FirstOrDefault();
+    }
+
     static double ErosionFactor(string file)
     {
         string path = file == null ? null : Find(file);
@@ -133,8 +147,8 @@ class Wepp
         shed.Insert(0, "climate = \"" + cmd["climate"] + "\"");
         foreach (int id in ids)
         {
-            if (Entry(shed, "management", id) == null) SetEntry(shed, "management", id, cmd["management"]);
-            if (Entry(shed, "soil", id) == null) SetEntry(shed, "soil", id, cmd["soil"]);
+            if (Entry(shed, "management", id) == null) SetEntry(shed, "management", id, FromGrid(cmd, "ManagementGrid", "landusedb.txt", sub, id) ?? cmd["management"]);
+            if (Entry(shed, "soil", id) == null) SetEntry(shed, "soil", id, FromGrid(cmd, "SoilGrid", "soilsdb.txt", sub, id) ?? cmd["soil"]);
         }
         File.WriteAllLines("weppshed.txt", shed);
 
