@@ -97,6 +97,7 @@ Public Class Project
                     Dim title As String = Xdotool("getwindowname " + w).FirstOrDefault()
                     If title <> "" And title <> "OK" Then
                         titles.Add(title)
+                        Threading.Thread.Sleep(500)
                         Xdotool("key --window " + w + " Return")
                         Exit For
                     End If
