@@ -84,8 +84,6 @@ namespace ESRI.ArcGIS.DataSourcesRaster
         public void Delete() { File.Delete(Path); }
     }
 
-    public class RasterDataset : RasterDatasetClass { }
-
     /// <summary>A folder of raster files.</summary>
     public class RasterWorkspace : IWorkspace, IRasterWorkspace
     {

@@ -121,8 +121,6 @@ namespace ESRI.ArcGIS.Carto
         public IRow GetRow(int oid) { return raster.GetRow(oid); }
     }
 
-    public class RasterLayer : RasterLayerClass { }
-
     /// <summary>The layers of a map, the top one first.</summary>
     public class Map : IMap, IActiveView
     {

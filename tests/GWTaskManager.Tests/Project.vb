@@ -118,8 +118,8 @@ Public Class Project
     End Function
 
     ''' <summary>Runs a stand-in program of the folder under mono, as its batch files do.</summary>
-    Public Sub RunProgram(ByVal name As String, Optional ByVal args As String = "")
-        Dim start As New ProcessStartInfo("mono", name + " " + args) With {.WorkingDirectory = Folder, .UseShellExecute = False}
+    Public Sub RunProgram(ByVal name As String)
+        Dim start As New ProcessStartInfo("mono", name) With {.WorkingDirectory = Folder, .UseShellExecute = False}
         Using p As Process = Process.Start(start)
             p.WaitForExit()
         End Using
