@@ -3,7 +3,10 @@
 // minimum source channel length in m) and, for an outlet, tmpdem1.pnt ("Point: X Y") it writes
 // FLOVEC.ARC (D8 flow directions, code 5 + 3 * row step + column step, rows counted southward),
 // NETFUL.ARC (1 on channel cells, NODATA elsewhere) and SUBWTA.ARC (the outlet's watershed:
-// channel ids ending in 4, hill ids ending in 1 to 3, 0 outside).
+// channel ids ending in 4, hill ids ending in 1 to 3, 0 outside). Before the D8 directions it
+// fills depressions in one priority-queue pass from the cells at the grid edge or beside NODATA:
+// each cell is raised to the lowest level from which it drains off the grid, and flats get a
+// tiny slope toward their outlet. All three grids follow from the filled surface; dem.asc stays.
 using System;
 using System.Collections.Generic;
 using System.Globalization;
@@ -15,10 +18,12 @@ class Topaz
     readonly Grid dem;
     readonly int[,] next;      // index of the cell each cell drains to, -1 for none
     readonly int[,] code;
+    const double FlatRise = 1e-4;   // m added per cell across a filled depression or flat
 
     Topaz(Grid dem)
     {
         this.dem = dem;
+        FillDepressions();
         next = new int[dem.Rows, dem.Cols];
         code = new int[dem.Rows, dem.Cols];
         for (int r = 0; r < dem.Rows; r++)
@@ -41,6 +46,35 @@ class Topaz
                         }
                     }
             }
+    }
+
+    void FillDepressions()
+    {
+        var done = new bool[dem.Rows, dem.Cols];
+        var queue = new SortedSet<(double Z, int Index)>();
+        for (int r = 0; r < dem.Rows; r++)
+            for (int c = 0; c < dem.Cols; c++)
+                for (int n = 0; n < 9 && dem.IsData(r, c) && !done[r, c]; n++)
+                    if (!dem.IsData(r + n / 3 - 1, c + n % 3 - 1))
+                    {
+                        done[r, c] = true;
+                        queue.Add((dem.Z[r, c], r * dem.Cols + c));
+                    }
+        while (queue.Count > 0)
+        {
+            var low = queue.Min;
+            queue.Remove(low);
+            int r = low.Index / dem.Cols, c = low.Index % dem.Cols;
+            for (int dr = -1; dr <= 1; dr++)
+                for (int dc = -1; dc <= 1; dc++)
+                {
+                    int rr = r + dr, cc = c + dc;
+                    if (!dem.IsData(rr, cc) || done[rr, cc]) continue;
+                    done[rr, cc] = true;
+                    dem.Z[rr, cc] = Math.Max(dem.Z[rr, cc], low.Z + FlatRise);
+                    queue.Add((dem.Z[rr, cc], rr * dem.Cols + cc));
+                }
+        }
     }
 
     public static int Run(string name)
@@ -194,6 +228,12 @@ class Topaz
                 if (fr == 0 && fc == 0) fr = 1;
                 int vr = from / dem.Cols - cr, vc = from % dem.Cols - cc;
                 int cross = fr * vc - fc * vr;
+                if (cross == 0 && !(isSourceLink[k] && head[k] == ch))
+                    for (int dr = -1; dr <= 1; dr++)          // the side of the channel's entry into ch
+                        for (int dc = -1; dc <= 1; dc++)
+                            if ((dr != 0 || dc != 0) && dem.IsData(cr + dr, cc + dc) && shedChannel[cr + dr, cc + dc]
+                                && link[cr + dr, cc + dc] == k && next[cr + dr, cc + dc] == ch)
+                                cross = dc * vr - dr * vc;
                 int side = cross > 0 ? 2 : cross < 0 ? 3 : (isSourceLink[k] && head[k] == ch ? 1 : 2);
                 sub.Z[r, c] = 10 * k + side;
             }
