@@ -6,6 +6,7 @@ using ESRI.ArcGIS.Geometry;
 using System.Windows.Forms;
 using GeoWEPP.Modules;
 using System.IO;
+using System.Globalization;
 using ESRI.ArcGIS.Carto;
 
 namespace GeoWEPP
@@ -116,13 +117,15 @@ namespace GeoWEPP
                         modMiscProgs.DeleteFile(subwtaAscFile);
 
                         // PRISM.PAR gets four lines: the GeoWEPP directory, the WEPP directory
-                        // with a trailing backslash, and the outlet x and y.
+                        // with a trailing backslash, and the outlet x and y, written with a
+                        // decimal point whatever the regional settings.
                         modMiscProgs.CreateFile(prismFile);              //Create the PRISM.PAR file
-                        string[] commandCollection2 = { WorkingDirectory.GeoWEPPDir, WorkingDirectory.WEPPDir + @"\", x.ToString(), y.ToString() };          //write the PRISM.PAR file
+                        string[] commandCollection2 = { WorkingDirectory.GeoWEPPDir, WorkingDirectory.WEPPDir + @"\", x.ToString(CultureInfo.InvariantCulture), y.ToString(CultureInfo.InvariantCulture) };          //write the PRISM.PAR file
                         modMiscProgs.FileWriter(prismFile, commandCollection2);
 
                         // The task manager gets the working directory with a trailing backslash,
-                        // the command name, and the outlet coordinates in map units.
+                        // the command name, and the outlet coordinates in map units, in the
+                        // regional number format that the task manager reads them back with.
                         string[] commandCollection = { WorkingDirectory.WorkingDir + @"\", (NewRun)? "CreateNewRunSubCatch" : "CreateSubCatch", x.ToString(), y.ToString() };
                         modMiscProgs.RunGWTaskManager(commandCollection);
 

@@ -32,7 +32,8 @@ namespace GEOWEPPInterface1
                 System.IO.File.Create(path).Close();
                 System.IO.StreamWriter sw = new System.IO.StreamWriter(path);
                 sw.WriteLine("@echo off");
-                sw.WriteLine(projectFolder + @"\demanly.exe");
+                // Quoted, so that a project folder with a space in its path stays one name.
+                sw.WriteLine("\"" + projectFolder + @"\demanly.exe" + "\"");
                 sw.WriteLine("exit");
                 sw.WriteLine("@cls");
                 sw.Close();
@@ -66,6 +67,7 @@ namespace GEOWEPPInterface1
             proc.Start();
             // Blocks the calling thread until the batch file and demanly.exe have finished.
             proc.WaitForExit();
+            proc.Dispose();
         }
     }
 }

@@ -21,8 +21,8 @@ namespace GEOWEPPInterface1
         /// <param name="projectDir"></param>
         public static void noDescriptionFile(string layerPath, string descriptionFileName, string projectDir)
         {
-            // Any failure, such as a missing file or fewer than six lines, is swallowed. In that
-            // case no description file is written and the caller is not told.
+            // On any failure, such as a missing file or fewer than six lines, no description file
+            // is written and a message says so.
             try
             {
                 //Initalize a list<string> that stores unique values in soil/LC layer and output to txt file
@@ -32,9 +32,8 @@ namespace GEOWEPPInterface1
                 //Retrieve header information of soil/LC layer
                 string row6 = lines[5];
                 // checkString is the last token of the sixth header line, which is the NODATA
-                // value. A cell is skipped when its text contains that token, not only when it
-                // equals it.
-                string checkString = row6.Split(new char[] { ' ' }).Last();
+                // value. A cell is skipped when its text equals that token.
+                string checkString = row6.Split(new char[] { ' ' }, StringSplitOptions.RemoveEmptyEntries).Last();
                 //Read in soil/LC layer and collect cell values
                 for (int i = 6; i < lines.Length; i++)
                 {
@@ -49,7 +48,7 @@ namespace GEOWEPPInterface1
                             // Soil entries have the form "3,,ASCII Code 3" and land-cover entries
                             // have the form "3 ASCII Code 3". Entries keep the order in which
                             // values first appear, scanning rows from top to bottom.
-                            if (!uniqueList.Contains(linesplit[c] + ",,ASCII Code " + linesplit[c]) && !linesplit[c].Contains(checkString))
+                            if (!uniqueList.Contains(linesplit[c] + ",,ASCII Code " + linesplit[c]) && linesplit[c] != checkString)
                             {
                                 uniqueList.Add(linesplit[c] + ",,ASCII Code " + linesplit[c]);
                             }
@@ -60,7 +59,7 @@ namespace GEOWEPPInterface1
                     //Compare soil/LC values to unique list
                     for (int c = 0; c < linesplit.Length; c++)
                     {
-                        if (!uniqueList.Contains(linesplit[c] + " ASCII Code " + linesplit[c]) && !linesplit[c].Contains(checkString))
+                        if (!uniqueList.Contains(linesplit[c] + " ASCII Code " + linesplit[c]) && linesplit[c] != checkString)
                         {
                             uniqueList.Add(linesplit[c] + " ASCII Code " + linesplit[c]);
                         }
@@ -74,6 +73,7 @@ namespace GEOWEPPInterface1
             }
             catch
             {
+                MessageBox.Show("Error occurred in creating default " + descriptionFileName + " file.");
                 return;
             }
         }
@@ -100,7 +100,7 @@ namespace GEOWEPPInterface1
                 // The row width comes from the first data row. Every row is written with that many
                 // cells, and every cell, including DEM NODATA cells, becomes 1.
                 var cellString = ulines[6];
-                var Celllines = cellString.Split(new[] { " " }, StringSplitOptions.None);
+                var Celllines = cellString.Split(new[] { " " }, StringSplitOptions.RemoveEmptyEntries);
                 //Create a uniform layer with all values = 1
                 for (int i = 0; i < Celllines.Length; i++)
                 {

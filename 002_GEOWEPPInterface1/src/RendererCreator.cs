@@ -53,7 +53,7 @@ namespace GEOWEPPInterface1
 
                 string strField = "Value";
 
-                int iField = pTable.FindField(strField);
+                int iField = bFlag ? pTable.FindField(strField) : -1;
 
                 IRasterRenderer pRasterRen = (IRasterRenderer) IOF.Create("esriCarto.RasterUniqueValueRenderer");
                 // pRasterRen and pRUVR are the same object, so binding the raster and calling
@@ -69,7 +69,7 @@ namespace GEOWEPPInterface1
 
                 pRUVR.HeadingCount = 1;
 
-                if (rowCount > 1)
+                if (rowCount > 0)
                 {
                     pRUVR.set_Heading(0, "All Data Values");
                     pRUVR.set_ClassCount(0, rowCount);
@@ -143,7 +143,7 @@ namespace GEOWEPPInterface1
 
             string strField = "Value";
 
-            int iField = pTable.FindField(strField);
+            int iField = bFlag ? pTable.FindField(strField) : -1;
 
             IRgbColor pRGBColor = (IRgbColor) IOF.Create("esriDisplay.RgbColor");
             // Color.FromName returns an all-zero colour for an unrecognised name, and ToWin32
@@ -219,7 +219,7 @@ namespace GEOWEPPInterface1
 
                 string strField = "Value";
 
-                int iField = pTable.FindField(strField);
+                int iField = bFlag ? pTable.FindField(strField) : -1;
 
                 IRasterRenderer pRasterRen = (IRasterRenderer) IOF.Create("esriCarto.RasterUniqueValueRenderer");
                 pRasterRen = pRUVR as IRasterRenderer;
@@ -233,7 +233,7 @@ namespace GEOWEPPInterface1
 
                 pRUVR.HeadingCount = 1;
 
-                if (rowCount > 1)
+                if (rowCount > 0)
                 {
                     pRUVR.set_Heading(0, "All Data Values");
                     pRUVR.set_ClassCount(0, rowCount);
@@ -305,7 +305,7 @@ namespace GEOWEPPInterface1
 
                 string strField = "Value";
 
-                int iField = pTable.FindField(strField);
+                int iField = bFlag ? pTable.FindField(strField) : -1;
 
                 IRasterRenderer pRasterRen = (IRasterRenderer) IOF.Create("esriCarto.RasterUniqueValueRenderer");
                 pRasterRen = pRUVR as IRasterRenderer;
@@ -339,20 +339,20 @@ namespace GEOWEPPInterface1
 
                     pRGBColor.RGB =
                         System.Drawing.ColorTranslator.ToWin32(System.Drawing.Color.FromArgb(rgb[0], rgb[1], rgb[2]));
+                    // A value with no label line of its own is "unassigned".
+                    label = "unassigned";
                     // DesFPath is read again for every table row, and blank lines are skipped.
                     string[] readText = File.ReadAllLines(DesFPath).Where(val => !string.IsNullOrEmpty(val)).ToArray();
                     if (!IsSoil)
                     {
-                        // No break follows a match, so the last matching line wins. When nothing
-                        // matches, label keeps the previous row's text, and "unassigned" applies
-                        // only before the first match.
+                        // No break follows a match, so the last matching line wins.
                         foreach (string s in readText)
                         {
                             // Non-soil lines are "value label", split at the first space so labels
                             // may contain spaces: "42 Mixed forest" gives label "Mixed forest".
                             string[] parts = s.Split(new[] {' '}, 2,
                                 StringSplitOptions.RemoveEmptyEntries); // removes the empty splits
-                            if (xVal == parts[0]) label = parts[1];
+                            if (xVal == parts[0] && parts.Length > 1) label = parts[1];
                         }
                     }
                     else
@@ -365,7 +365,7 @@ namespace GEOWEPPInterface1
                             // "12,,Clay" gives parts {"12","Clay"} and label "Clay".
                             string[] parts = s.Split(new[] {','}, 3,
                                 StringSplitOptions.RemoveEmptyEntries); // removes the empty splits
-                            if (xVal == parts[0])
+                            if (xVal == parts[0] && parts.Length > 1)
                                 if (parts.Length == 2)
                                     label = parts[1];
                                 else if (string.IsNullOrEmpty(parts[2]))

@@ -30,10 +30,9 @@ namespace GEOWEPPInterface1
 
             for (int i = 0; i < lines.Length; i++)
             {
-                // The whole line is searched as a substring and the first hit wins. Class "1"
-                // therefore also matches a line for 10, or a line whose colour contains a 1, so
-                // legend order decides the match.
-                if(lines[i].Contains(class_to_render))
+                // The key field must equal the class, so class "1" does not take the line of
+                // class 10; the first such line wins.
+                if(lines[i].Split(':')[0] == class_to_render)
                 {
                     string[] linesArray = lines[i].Split(':');
                     string remaining_line = linesArray[1];
@@ -77,7 +76,7 @@ namespace GEOWEPPInterface1
 
             for (int i = 0; i < lines.Length; i++)
             {
-                if (lines[i].Contains(class_to_render))
+                if (lines[i].Split(':')[0] == class_to_render)
                 {
                     string[] line = lines[i].Split(new char[]{':'});
                     
@@ -104,7 +103,7 @@ namespace GEOWEPPInterface1
 
             for (int i = 0; i < lines.Length; i++)
             {
-                if (lines[i].Contains(class_to_render))
+                if (lines[i].Split(':')[0] == class_to_render)
                 {
                     string[] line = lines[i].Split(new char[] { ':' });
 
@@ -131,9 +130,9 @@ namespace GEOWEPPInterface1
             {
                 string[] linesArray = lines[i].Split(':');
                 
-                // The search is limited to the key field but is still a substring match, so 1 also
-                // matches 12. If no line matches, the default array gives black (0,0,0).
-                if (linesArray[0].Contains(inputValue.ToString()))
+                // The key field must equal the value, so 1 does not match 12. If no line matches,
+                // the default array gives black (0,0,0).
+                if (linesArray[0] == inputValue.ToString())
                 {
                    
                      string remaining_line = linesArray[1];
@@ -173,7 +172,7 @@ namespace GEOWEPPInterface1
                 }
                 string[] linesArray = lines[i].Split(':');
 
-                if (linesArray[0].Contains(inputValue.ToString()))
+                if (linesArray[0] == inputValue.ToString())
                 {
                     string remaining_line = linesArray[1];
                     string[] rgbs = remaining_line.Split(',');
@@ -206,11 +205,11 @@ namespace GEOWEPPInterface1
             for (int i = 0; i < lines.Length; i++)
             {
                 string[] line = lines[i].Split(new char[] { ':' });
-                if (line[0].Contains(inputValue.ToString()))
+                if (line[0] == inputValue.ToString())
                 {
                     
 
-                    // Returns "" when no key field contains the value.
+                    // Returns "" when no key field equals the value.
                     label_to_render = line[2];
                     return label_to_render;
                 }

@@ -32,8 +32,8 @@ namespace GEOWEPPInterface1
                 string demAscIIfile = DEM_ASCII_file;
                 string projectLocation = project_location;
 
-                // FormatDEMFile handles its own errors, so GWMeat still runs when dem.asc could
-                // not be written.
+                // FormatDEMFile shows its own error and passes it on, so GWMeat does not run
+                // when dem.asc could not be written.
                 FormatDEMFile(demAscIIfile, projectLocation);
 
 
@@ -51,8 +51,8 @@ namespace GEOWEPPInterface1
 
         /// <summary>
         /// Expects the six-line ESRI ASCII grid header: ncols on line one, nrows on line two and
-        /// NODATA_value on line six. Grid rows must then follow one per text line. On error only a
-        /// message box is shown, so no dem.asc is written and the caller carries on.
+        /// NODATA_value on line six. Grid rows must then follow one per text line. On error a
+        /// message box is shown, no dem.asc is written and the error goes on to the caller.
         /// </summary>
         private static void FormatDEMFile(string DEM_ASCII_file, string project_location)
         {
@@ -118,6 +118,7 @@ namespace GEOWEPPInterface1
             catch (Exception ex)
             {
                 MessageBox.Show("Error formating input DEM file to correct format\n " + ex.Message);
+                throw;
             }
         }
 

@@ -121,9 +121,9 @@ Module GWTaskManager
 
     ''' <summary>
     ''' Turns a space-separated grid row into integers. The replacements go from the longest run to
-    ''' the shortest so that each run of two to six spaces becomes a single comma; replacing single
-    ''' spaces first would leave empty fields. Example: "  3     12  7" becomes "3,12,7". On any
-    ''' error the message is shown and the function returns Nothing.
+    ''' the shortest so that each run of two to six spaces becomes a single comma; the empty fields
+    ''' of a longer run or a blank line are dropped. Example: "  3     12  7" becomes "3,12,7". On
+    ''' any error the message is shown and the function returns Nothing.
     ''' </summary>
     Public Function GetValues(ByVal Line As String) As Integer()
         On Error GoTo GValError
@@ -135,7 +135,7 @@ Module GWTaskManager
         Line = Line.Replace("  ", ",")
         Line = Line.Replace(" ", ",")
         Dim II As Integer
-        Dim Results() As String = Line.Split(","c) 'Then I remove the spaces and replace them with commas to convert the line to string array
+        Dim Results() As String = Line.Split(New Char() {","c}, StringSplitOptions.RemoveEmptyEntries) 'Then I remove the spaces and replace them with commas to convert the line to string array
         Dim TempValues(Results.GetUpperBound(0)) As Integer
         For II = 0 To Results.GetUpperBound(0)
             TempValues(II) = Results(II)
@@ -316,7 +316,7 @@ GValError:
                 BAT.WriteLine("@echo off")
                 ' The editor is given the file pattern, the hill number and 1. The batch file
                 ' closes its own window with exit.
-                Command = WorkingDir + "topwepp4.exe *.rot " + CellStatus + " 1"
+                Command = Chr(34) + WorkingDir + "topwepp4.exe" + Chr(34) + " *.rot " + CellStatus + " 1"
                 BAT.WriteLine(Command)
                 BAT.WriteLine("exit")
                 BAT.WriteLine("@cls")
@@ -328,6 +328,8 @@ GValError:
                         MyLine = MySR.ReadLine
                         If MyLine = "management[" + CellStatus + "] = [null]" Then
                             MsgBox("Land Management has been set to NULL. Try double clicking your selection.", MsgBoxStyle.Critical, "Land Management is NULL!")
+                            Flag = False
+                            Exit Do
                         Else
                             Flag = True
                         End If
@@ -347,7 +349,7 @@ GValError:
             If MsgResult = vbYes Then
                 BAT = File.CreateText(BatchFile)
                 BAT.WriteLine("@echo off")
-                Command = WorkingDir + "topwepp4.exe *.sol " + CellStatus + " 1"
+                Command = Chr(34) + WorkingDir + "topwepp4.exe" + Chr(34) + " *.sol " + CellStatus + " 1"
                 BAT.WriteLine(Command)
                 BAT.WriteLine("exit")
                 BAT.WriteLine("@cls")
@@ -359,6 +361,8 @@ GValError:
                         MyLine = MySR.ReadLine
                         If MyLine = "soil[" + CellStatus + "] = [null]" Then
                             MsgBox("Soil Parameter has been set to NULL. Try double clicking your selection.", MsgBoxStyle.Critical, "Soil Paramter is NULL!")
+                            Flag = False
+                            Exit Do
                         Else
                             Flag = True
                         End If
@@ -449,6 +453,7 @@ GValError:
                             Soil = Trim(Line)
                         End If
                     Loop
+                    wshedsr.Close()
                     Dim PrjWriter As System.IO.StreamWriter = File.CreateText(PrjFile)
                     PrjWriter.WriteLine("#")
                     PrjWriter.WriteLine("# WEPP project for GeoWEPP Hillslope function")
@@ -570,8 +575,8 @@ GValError:
     ''' Returns, as text, the subwta.arc value of the cell holding the point; "0" marks a point
     ''' outside the watershed. Row 0 is the northern edge, so the row index is counted down from the
     ''' last row. Example with xllcorner 400000, yllcorner 4000000, cellsize 30 and 100 rows: X
-    ''' 400095 gives 96 \ 30 = column 3, and Y 4000095 gives row 99 - 3 = 96. A point off the grid
-    ''' raises an error, shows the message and returns Nothing.
+    ''' 400095 gives Int(95 / 30) = column 3, and Y 4000095 gives row 99 - 3 = 96. A point off the
+    ''' grid raises an error, shows the message and returns "0", as outside the watershed.
     ''' </summary>
     Public Function CheckCellData(ByVal WorkingDir As String, ByVal XCoord As String, ByVal YCoord As String) As String
         On Error GoTo ChCSubError
@@ -597,7 +602,7 @@ GValError:
         Dim yllcorner As Single = Line
         Line = FirstSix(4)
         Line = Replace(Line, "cellsize", " ") : Line = Trim(Line)
-        Dim cellsize As Long = CSng(Line)
+        Dim cellsize As Single = CSng(Line)
         ' The arrays get one extra row and column; only the indexes up to the decremented counts
         ' are filled.
         ReDim GRID(nrows, ncols)
@@ -624,11 +629,12 @@ GValError:
             Next
         Next
         SubwtaFile.Close()
-        Dim CellX As Integer = (CSng(XCoord) - xllcorner + 1) \ cellsize
-        Dim CellY As Integer = nrows - (CSng(YCoord) - yllcorner + 1) \ cellsize
+        Dim CellX As Integer = Int((CSng(XCoord) - xllcorner) / cellsize)
+        Dim CellY As Integer = nrows - Int((CSng(YCoord) - yllcorner) / cellsize)
         Return GRID(CellY, CellX)
 ChCSubError:
         MsgBox("An Error has occured. Error code: CheCellErr", MsgBoxStyle.OkOnly, "GWTaskManager Error")
+        Return "0"
     End Function
 
     ''' <summary>
@@ -747,22 +753,22 @@ ChCSubError:
             ntCfile.WriteLine("del weppLoss.arc")
             ntCfile.WriteLine("del weppFLoss.arc")
             If ReRun = False Then
-                bat = WorkingDir + "climport.exe *.cli 0 1"
+                bat = Chr(34) + WorkingDir + "climport.exe" + Chr(34) + " *.cli 0 1"
                 ntCfile.WriteLine(bat)
             End If
             Dim soilfile As String = WorkingDir + "soilsmap.asc"
             ' Soil and land cover are rebuilt through topwepp4 with hill 0 only when their grid
             ' maps are absent.
             If Not System.IO.File.Exists(soilfile) Then
-                bat = WorkingDir + "\topwepp4.exe *.sol 0 1"
+                bat = Chr(34) + WorkingDir + "\topwepp4.exe" + Chr(34) + " *.sol 0 1"
                 ntCfile.WriteLine(bat)
             End If
             Dim landfile As String = WorkingDir + "landcov.asc"
             If Not System.IO.File.Exists(landfile) Then
-                bat = WorkingDir + "\topwepp4.exe *.rot 0 1"
+                bat = Chr(34) + WorkingDir + "\topwepp4.exe" + Chr(34) + " *.rot 0 1"
                 ntCfile.WriteLine(bat)
             End If
-            bat = WorkingDir + "topwepp2"
+            bat = Chr(34) + WorkingDir + "topwepp2" + Chr(34)
             ntCfile.WriteLine(bat)
             ntCfile.WriteLine("del *.out")
             ntCfile.WriteLine("del gridnames.txt")
@@ -984,11 +990,11 @@ ChCSubError:
             Dim mbatfile As String = WorkingDir + "network.bat"
             Dim batwriter As System.IO.StreamWriter = File.CreateText(mbatfile)
             batwriter.WriteLine("@echo off")
-            Dim bat As String = WorkingDir + "demanly.exe"
+            Dim bat As String = Chr(34) + WorkingDir + "demanly.exe" + Chr(34)
             batwriter.WriteLine(bat)
-            bat = WorkingDir + "dednm.exe <one.inp"
+            bat = Chr(34) + WorkingDir + "dednm.exe" + Chr(34) + " <one.inp"
             batwriter.WriteLine(bat)
-            bat = WorkingDir + "rasfor.exe"
+            bat = Chr(34) + WorkingDir + "rasfor.exe" + Chr(34)
             batwriter.WriteLine(bat)
             batwriter.WriteLine("del netful.asc")
             ' netful.asc is refreshed from the new NETFUL.ARC so that later steps read the current
@@ -1252,12 +1258,12 @@ ChCSubError:
                 Dim UTMEast As String
                 Dim UTMNorth As String
                 ' The coordinate is split into its integer part and its first four decimals,
-                ' truncated. Example: "400105.25" gives "400105" and "2500"; a zero fraction is
-                ' written as "0000".
+                ' truncated and written with four digits. Example: "400105.25" gives "400105" and
+                ' "2500", "400105.05" gives "0500"; a zero fraction is written as "0000".
                 UTMEasting = CInt(Fix(CDbl(PointX)))
                 UTMNorthing = CInt(Fix(CDbl(PointY)))
-                UTMEast = CInt(Fix((PointX - UTMEasting) * 10000))
-                UTMNorth = CInt(Fix((PointY - UTMNorthing) * 10000))
+                UTMEast = CInt(Fix((PointX - UTMEasting) * 10000)).ToString("0000")
+                UTMNorth = CInt(Fix((PointY - UTMNorthing) * 10000)).ToString("0000")
                 If UTMEast = "0" Then UTMEast = "0000"
                 If UTMNorth = "0" Then UTMNorth = "0000"
 
@@ -1276,15 +1282,15 @@ ChCSubError:
                 batwriter.WriteLine("del bluebook.f80")
                 batwriter.WriteLine("del bluebook.sum")
 
-                bat = WorkingDir + "utms.exe <utms.inp"
+                bat = Chr(34) + WorkingDir + "utms.exe" + Chr(34) + " <utms.inp"
                 batwriter.WriteLine(bat)
-                bat = WorkingDir + "convdem.exe"
+                bat = Chr(34) + WorkingDir + "convdem.exe" + Chr(34)
                 batwriter.WriteLine(bat)
-                bat = WorkingDir + "dednm.exe <one.inp"
+                bat = Chr(34) + WorkingDir + "dednm.exe" + Chr(34) + " <one.inp"
                 batwriter.WriteLine(bat)
-                bat = WorkingDir + "raspro.exe"
+                bat = Chr(34) + WorkingDir + "raspro.exe" + Chr(34)
                 batwriter.WriteLine(bat)
-                bat = WorkingDir + "rasfor.exe"
+                bat = Chr(34) + WorkingDir + "rasfor.exe" + Chr(34)
                 batwriter.WriteLine(bat)
                 batwriter.WriteLine("del subwta.asc")
                 batwriter.WriteLine("copy SUBWTA.ARC subwta.asc")
@@ -1508,8 +1514,6 @@ FldBye:
                     sr.ReadLine()
                 Next
 
-                nrows = nrows - 1
-                ncols = ncols - 1
                 For I = 0 To nrows
                     Line = sr.ReadLine
                     Line = Trim(Line)

@@ -68,22 +68,22 @@ Public Class VBFlow
         Line = Line.Replace("  ", ",")
         ' Each run of up to 10 blanks is now one comma. For example, "1.5   2  3" becomes
         ' "1.5,2,3". A run longer than 10 blanks, or a comma already in the line, leaves two
-        ' commas in a row and an empty entry.
+        ' commas in a row, and the empty entry between them is dropped.
         Line = Line.Replace(" ", ",")
 
         'Split the new line into an array of decimal values
         ReDim Delim(0)
         Delim(0) = ","
         Dim ReadData() As String
-        ReadData = Line.Split(Delim)
+        ReadData = Line.Split(Delim, StringSplitOptions.RemoveEmptyEntries)
 
         ' This sizes the array to exactly one value per field.
         ReDim Values(ReadData.GetUpperBound(0))
 
         'Copy string values to decimals
         For X = 0 To ReadData.GetUpperBound(0)
-            ' Text is converted to Decimal with the current culture. An empty or non-numeric entry
-            ' throws, and that includes the single empty entry produced by a blank line.
+            ' Text is converted to Decimal with the current culture. A non-numeric entry throws; a
+            ' blank line gives no entries.
             Values(X) = ReadData(X)
         Next
 
@@ -120,17 +120,17 @@ Public Class VBFlow
         'Start compairing flow vectors
         '1st Ring---------------------------------------------------------
         '1)To the Upper Left, Value = 9
-        If (GRID(i - 1, j - 1) = 0 And FlowVectors(i - 1, j - 1) = 9) Then
+        If (GRID(i - 1, j - 1) = 0 And FlowVectors(i - 1, j - 1) = 9 And Boundary(i - 1, j - 1) = 1) Then
             ' Callers only test whether an entry is -1, so the stored value only needs to differ
-            ' from -1. A matched neighbour is one whose GRID is 0 and whose flow code is the one
-            ' listed for that side.
+            ' from -1. A matched neighbour is one inside the model area whose GRID is 0 and whose
+            ' flow code is the one listed for that side.
             Neighbors(0, 0) = Val
         Else
             Neighbors(0, 0) = -1
         End If
 
         '2) Directly above, Value = 8
-        If (GRID(i - 1, j) = 0 And FlowVectors(i - 1, j) = 8) Then
+        If (GRID(i - 1, j) = 0 And FlowVectors(i - 1, j) = 8 And Boundary(i - 1, j) = 1) Then
             Neighbors(0, 1) = Val
         Else
             Neighbors(0, 1) = -1
@@ -138,7 +138,7 @@ Public Class VBFlow
         End If
 
         '3)To the Upper Right, Value = 7
-        If (GRID(i - 1, j + 1) = 0 And FlowVectors(i - 1, j + 1) = 7) Then
+        If (GRID(i - 1, j + 1) = 0 And FlowVectors(i - 1, j + 1) = 7 And Boundary(i - 1, j + 1) = 1) Then
             Neighbors(0, 2) = Val
         Else
             Neighbors(0, 2) = -1
@@ -147,7 +147,7 @@ Public Class VBFlow
         '-----------------------------------------------------------------
         '2nd Ring---------------------------------------------------------
         '4) Directly Right, Value = 4
-        If (GRID(i, j + 1) = 0 And FlowVectors(i, j + 1) = 4) Then
+        If (GRID(i, j + 1) = 0 And FlowVectors(i, j + 1) = 4 And Boundary(i, j + 1) = 1) Then
             Neighbors(1, 2) = Val
         Else
             Neighbors(1, 2) = -1
@@ -155,7 +155,7 @@ Public Class VBFlow
         End If
 
         '5)To the Lower Right, Value = 1
-        If (GRID(i + 1, j + 1) = 0 And FlowVectors(i + 1, j + 1) = 1) Then
+        If (GRID(i + 1, j + 1) = 0 And FlowVectors(i + 1, j + 1) = 1 And Boundary(i + 1, j + 1) = 1) Then
             Neighbors(2, 2) = Val
         Else
             Neighbors(2, 2) = -1
@@ -163,7 +163,7 @@ Public Class VBFlow
         End If
 
         '6) Directly Below, Value = 2
-        If (GRID(i + 1, j) = 0 And FlowVectors(i + 1, j) = 2) Then
+        If (GRID(i + 1, j) = 0 And FlowVectors(i + 1, j) = 2 And Boundary(i + 1, j) = 1) Then
             Neighbors(2, 1) = Val
         Else
             Neighbors(2, 1) = -1
@@ -171,7 +171,7 @@ Public Class VBFlow
         End If
 
         '7)To the Lower Left, Value = 3
-        If (GRID(i + 1, j - 1) = 0 And FlowVectors(i + 1, j - 1) = 3) Then
+        If (GRID(i + 1, j - 1) = 0 And FlowVectors(i + 1, j - 1) = 3 And Boundary(i + 1, j - 1) = 1) Then
             Neighbors(2, 0) = Val
         Else
             Neighbors(2, 0) = -1
@@ -180,7 +180,7 @@ Public Class VBFlow
         '-----------------------------------------------------------------
         '3rd Ring---------------------------------------------------------
         '8) Directly Left, Value = 6
-        If (GRID(i, j - 1) = 0 And FlowVectors(i, j - 1) = 6) Then
+        If (GRID(i, j - 1) = 0 And FlowVectors(i, j - 1) = 6 And Boundary(i, j - 1) = 1) Then
             'Only assign if a value has been set
             If (Neighbors(0, 0) <> -1) Then
                 Neighbors(1, 0) = Neighbors(0, 0)
@@ -231,8 +231,8 @@ Public Class VBFlow
         'Now populate our 2D array
         '---Next comes the array "Dimensions"
         Dim Y As Integer = 0
-        ' Reading stops when Peek returns -1 at the end of the stream. Every remaining line,
-        ' including a blank trailing one, is parsed as data.
+        ' Reading stops when Peek returns -1 at the end of the stream. Every remaining line is
+        ' parsed as data; a blank trailing one gives no values.
         Do While File.Peek() <> -1
             Dim DecLine() As Decimal
             Line = File.ReadLine  'now read the first line of data

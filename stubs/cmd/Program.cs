@@ -1,8 +1,8 @@
 // Stand-in for cmd.exe, the Windows command interpreter, which is not to be had on Linux.
 // It runs "cmd.exe /c file.bat [args]" in the current folder, with the few commands the
 // project's batch files use: @echo off, echo, cls, del (with wildcards), copy (overwrites), exit,
-// and program lines "path\prog[.exe] args [<input]". Names match case-insensitively, as on
-// Windows; a managed .exe runs under mono.
+// and program lines "path\prog[.exe] args [<input]", the program's name quoted where its path
+// holds a space. Names match case-insensitively, as on Windows; a managed .exe runs under mono.
 using System;
 using System.Diagnostics;
 using System.IO;
@@ -88,7 +88,10 @@ class Cmd
             input = line.Substring(lt + 1).Trim();
             line = line.Substring(0, lt).Trim();
         }
-        string[] words = line.Split(new[] { ' ', '\t' }, 2, StringSplitOptions.RemoveEmptyEntries);
+        // A program name in quotes may hold spaces: "path with space\prog.exe" args
+        int quote = line.StartsWith("\"") ? line.IndexOf('"', 1) : -1;
+        string[] words = quote > 0 ? new[] { line.Substring(1, quote - 1), line.Substring(quote + 1).Trim() }
+            : line.Split(new[] { ' ', '\t' }, 2, StringSplitOptions.RemoveEmptyEntries);
         string program = Find(words[0]) ?? Find(words[0] + ".exe");
         if (program == null)
         {

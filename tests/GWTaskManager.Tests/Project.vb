@@ -26,7 +26,8 @@ Public Class Project
     End Function
 
     Public Sub New()
-        Folder = Path.Combine(Path.GetTempPath(), "gwtask" + Guid.NewGuid().ToString("N").Substring(0, 8))
+        ' A space in the folder's name, as user and program folders often have.
+        Folder = Path.Combine(Path.GetTempPath(), "gwtask " + Guid.NewGuid().ToString("N").Substring(0, 8))
         Directory.CreateDirectory(Folder)
         For Each f As String In Directory.GetFiles(RequiredFiles)
             File.Copy(f, Path.Combine(Folder, Path.GetFileName(f)))

@@ -14,6 +14,17 @@ Public Class HillTasks
     End Sub
 
     <Fact>
+    Public Sub HillInfoFindsTheHillOnAGridOfFractionalCellSize()
+        Dim p As Project = Simulated()
+        ' The same grid with cells of 2.5 m: the centre of row 4, column 3 (hill 22).
+        Dim subwta() As String = File.ReadAllLines(p.FilePath("SUBWTA.ARC"))
+        subwta(4) = "cellsize 2.5"
+        File.WriteAllLines(p.FilePath("SUBWTA.ARC"), subwta)
+        Dim seen = p.Run({}, "HillInfo", "400008.75", "4000023.75")
+        Assert.StartsWith("Selected Hill Parameters|Topaz Hill Number: 22" + vbCrLf, seen.Single())
+    End Sub
+
+    <Fact>
     Public Sub HillInfoOutsideTheWatershedSaysSoAndEnds()
         Dim p As Project = Simulated()
         Dim titles = p.RunChild("HillInfo", "400075", "4000045")
@@ -117,5 +128,11 @@ Public Class HillTasks
         Next
         Assert.True(labelled > 10)
         Assert.Equal("14", hills(5)(7))
+        ' Wider gaps between the values and a blank last line read the same.
+        Dim before() As String = File.ReadAllLines(p.FilePath("NHillNum.SGZ"))
+        Dim flovec() As String = File.ReadAllLines(p.FilePath("FLOVEC.ARC"))
+        File.WriteAllLines(p.FilePath("FLOVEC.ARC"), flovec.Take(6).Concat(flovec.Skip(6).Select(Function(l) l.Replace(" ", "        "))).Concat({""}))
+        p.Run({}, "VBFlow")
+        Assert.Equal(before, File.ReadAllLines(p.FilePath("NHillNum.SGZ")))
     End Sub
 End Class

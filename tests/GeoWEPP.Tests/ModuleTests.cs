@@ -74,6 +74,24 @@ namespace GeoWEPP.Tests
             }
         }
 
+        [Fact]
+        public void CreateErosionPatternAddsTheLayersOfTheClassedGrids()
+        {
+            using (var host = new AddInHost())
+            using (var dialogs = new Dialogs())
+            {
+                // The classed grids and their names as the task manager leaves them; the loss
+                // grids they came from need not be there.
+                host.WriteGrid("weppfloss.asc", "1 2 3", "4 5 6");
+                host.WriteGrid("wepploss.asc", "7 8 9", "10 3 3");
+                File.WriteAllLines(host.FilePath("gridnames.txt"), new[] { host.Folder + "\\Onsite2", host.Folder + "\\Offsite2" });
+                new modRasterDataManager().CreateErosionPattern(host.FilePath("gridnames.txt"), host.Document, false);
+                Assert.Empty(dialogs.Seen);
+                var map = host.Document.FocusMap;
+                Assert.Equal(new[] { "Offsite2.tif", "Onsite2.tif" }, Enumerable.Range(0, map.LayerCount).Select(i => map.get_Layer(i).Name));
+            }
+        }
+
         [Theory]
         [InlineData("onsite", "Soil Loss")]
         [InlineData("offsite", "Sediment Yield")]

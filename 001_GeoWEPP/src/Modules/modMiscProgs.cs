@@ -86,6 +86,7 @@ namespace GeoWEPP.Modules
                 // This waits on the UI thread, so ArcMap does not respond until the program
                 // closes.
                 processTemp.WaitForExit();
+                processTemp.Dispose();
             }
             catch (Exception ex)
             {

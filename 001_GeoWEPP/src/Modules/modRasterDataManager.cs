@@ -175,7 +175,7 @@ namespace GeoWEPP.Modules
                 modRender SedimentStyle = new modRender();
 
                 //add it to the data view
-                if (File.Exists(WorkingDirectory.WorkingDir + "\\weppfloss.arc"))
+                if (File.Exists(WorkingDirectory.WorkingDir + "\\weppfloss.asc"))
                 {
                     // If the grid-name file was missing, wt_onsite and s_onsite are still null
                     // here. The path then becomes only "\" plus an empty name, and the layer
@@ -195,7 +195,7 @@ namespace GeoWEPP.Modules
                     }
                 }
 
-                if (File.Exists(WorkingDirectory.WorkingDir + "\\wepploss.arc"))
+                if (File.Exists(WorkingDirectory.WorkingDir + "\\wepploss.asc"))
                 {
                     String fullpathraster2 = wt_offsite + "\\" + s_offsite;
 
