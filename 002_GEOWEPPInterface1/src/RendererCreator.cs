@@ -27,17 +27,13 @@ namespace GEOWEPPInterface1
             try
             {
                 string label = "unassigned";
-                IRaster pRas = (IRaster) IOF.Create("esriGeodatabase.Raster");
-                pRas = pRasterLayer.Raster;
+                IRaster pRas = pRasterLayer.Raster;
 
-                IRasterBandCollection pRasCol = (IRasterBandCollection) IOF.Create("esriDataSourcesRaster.Raster");
-                pRasCol = pRas as IRasterBandCollection;
+                IRasterBandCollection pRasCol = pRas as IRasterBandCollection;
 
-                IRasterBand pRasBand = (IRasterBand) IOF.Create("esriDataSourcesRaster.RasterBand");
-                pRasBand = pRasCol.Item(0);
+                IRasterBand pRasBand = pRasCol.Item(0);
 
-                ITable pTable = (ITable) IOF.Create("esriCarto.RasterLayer");
-                pTable = null;
+                ITable pTable = null;
 
                 int rowCount = 0;
                 bool bFlag = false;
@@ -55,17 +51,15 @@ namespace GEOWEPPInterface1
 
                 int iField = bFlag ? pTable.FindField(strField) : -1;
 
-                IRasterRenderer pRasterRen = (IRasterRenderer) IOF.Create("esriCarto.RasterUniqueValueRenderer");
                 // pRasterRen and pRUVR are the same object, so binding the raster and calling
                 // Update here prepare the renderer that receives the classes below.
-                pRasterRen = pRUVR as IRasterRenderer;
+                IRasterRenderer pRasterRen = pRUVR as IRasterRenderer;
 
                 pRasterRen.Raster = pRas;
                 pRasterRen.Update();
 
                 IRgbColor pRGBColor = (IRgbColor) IOF.Create("esriDisplay.RgbColor");
                 ISimpleFillSymbol simpFS = (ISimpleFillSymbol) IOF.Create("esriDisplay.SimpleFillSymbol");
-                IRow pRow = (IRow) IOF.Create("esriGeoDatabase.row");
 
                 pRUVR.HeadingCount = 1;
 
@@ -80,7 +74,7 @@ namespace GEOWEPPInterface1
                 // value's string form, so a value of 5 is searched for as "5".
                 for (int i = 0; i < rowCount; i++)
                 {
-                    pRow = pTable.GetRow(i);
+                    IRow pRow = pTable.GetRow(i);
 
                     object xVal = pRow.Value[iField];
                     Console.WriteLine(xVal);
@@ -118,17 +112,13 @@ namespace GEOWEPPInterface1
         public static void RasterUniqueRender(IRasterLayer pRasterLayer, string pColorName, string pLabel,
             IRasterUniqueValueRenderer pRUVR, IObjectFactory IOF)
         {
-            IRaster pRas = (IRaster) IOF.Create("esriGeodatabase.Raster");
-            pRas = pRasterLayer.Raster;
+            IRaster pRas = pRasterLayer.Raster;
 
-            IRasterBandCollection pRasCol = (IRasterBandCollection) IOF.Create("esriDataSourcesRaster.Raster");
-            pRasCol = pRas as IRasterBandCollection;
+            IRasterBandCollection pRasCol = pRas as IRasterBandCollection;
 
-            IRasterBand pRasBand = (IRasterBand) IOF.Create("esriDataSourcesRaster.RasterBand");
-            pRasBand = pRasCol.Item(0);
+            IRasterBand pRasBand = pRasCol.Item(0);
 
-            ITable pTable = (ITable) IOF.Create("esriCarto.RasterLayer");
-            pTable = null;
+            ITable pTable = null;
 
             int rowCount = 0;
             bool bFlag = false;
@@ -153,8 +143,7 @@ namespace GEOWEPPInterface1
             ISimpleFillSymbol simpFS = (ISimpleFillSymbol) IOF.Create("esriDisplay.SimpleFillSymbol");
             simpFS.Color = pRGBColor;
 
-            IRasterRenderer pRasterRen = (IRasterRenderer) IOF.Create("esriCarto.RasterUniqueValueRenderer");
-            pRasterRen = pRUVR as IRasterRenderer;
+            IRasterRenderer pRasterRen = pRUVR as IRasterRenderer;
 
             pRasterRen.Raster = pRas;
             pRasterRen.Update();
@@ -194,17 +183,13 @@ namespace GEOWEPPInterface1
             try
             {
                 string label = "unassigned";
-                IRaster pRas = (IRaster) IOF.Create("esriGeodatabase.Raster");
-                pRas = pRasterLayer.Raster;
+                IRaster pRas = pRasterLayer.Raster;
 
-                IRasterBandCollection pRasCol = (IRasterBandCollection) IOF.Create("esriDataSourcesRaster.Raster");
-                pRasCol = pRas as IRasterBandCollection;
+                IRasterBandCollection pRasCol = pRas as IRasterBandCollection;
 
-                IRasterBand pRasBand = (IRasterBand) IOF.Create("esriDataSourcesRaster.RasterBand");
-                pRasBand = pRasCol.Item(0);
+                IRasterBand pRasBand = pRasCol.Item(0);
 
-                ITable pTable = (ITable) IOF.Create("esriCarto.RasterLayer");
-                pTable = null;
+                ITable pTable = null;
 
                 int rowCount = 0;
                 bool bFlag = false;
@@ -221,15 +206,13 @@ namespace GEOWEPPInterface1
 
                 int iField = bFlag ? pTable.FindField(strField) : -1;
 
-                IRasterRenderer pRasterRen = (IRasterRenderer) IOF.Create("esriCarto.RasterUniqueValueRenderer");
-                pRasterRen = pRUVR as IRasterRenderer;
+                IRasterRenderer pRasterRen = pRUVR as IRasterRenderer;
 
                 pRasterRen.Raster = pRas;
                 pRasterRen.Update();
 
                 IRgbColor pRGBColor = (IRgbColor) IOF.Create("esriDisplay.RgbColor");
                 ISimpleFillSymbol simpFS = (ISimpleFillSymbol) IOF.Create("esriDisplay.SimpleFillSymbol");
-                IRow pRow = (IRow) IOF.Create("esriGeoDatabase.row");
 
                 pRUVR.HeadingCount = 1;
 
@@ -242,7 +225,7 @@ namespace GEOWEPPInterface1
 
                 for (int i = 0; i < rowCount; i++)
                 {
-                    pRow = pTable.GetRow(i);
+                    IRow pRow = pTable.GetRow(i);
 
                     object xVal = pRow.Value[iField];
                     Console.WriteLine(xVal);
@@ -280,17 +263,13 @@ namespace GEOWEPPInterface1
             try
             {
                 string label = "unassigned";
-                IRaster pRas = (IRaster) IOF.Create("esriGeodatabase.Raster");
-                pRas = pRasterLayer.Raster;
+                IRaster pRas = pRasterLayer.Raster;
 
-                IRasterBandCollection pRasCol = (IRasterBandCollection) IOF.Create("esriDataSourcesRaster.Raster");
-                pRasCol = pRas as IRasterBandCollection;
+                IRasterBandCollection pRasCol = pRas as IRasterBandCollection;
 
-                IRasterBand pRasBand = (IRasterBand) IOF.Create("esriDataSourcesRaster.RasterBand");
-                pRasBand = pRasCol.Item(0);
+                IRasterBand pRasBand = pRasCol.Item(0);
 
-                ITable pTable = (ITable) IOF.Create("esriCarto.RasterLayer");
-                pTable = null;
+                ITable pTable = null;
 
                 int rowCount = 0;
                 bool bFlag = false;
@@ -307,15 +286,13 @@ namespace GEOWEPPInterface1
 
                 int iField = bFlag ? pTable.FindField(strField) : -1;
 
-                IRasterRenderer pRasterRen = (IRasterRenderer) IOF.Create("esriCarto.RasterUniqueValueRenderer");
-                pRasterRen = pRUVR as IRasterRenderer;
+                IRasterRenderer pRasterRen = pRUVR as IRasterRenderer;
 
                 pRasterRen.Raster = pRas;
                 pRasterRen.Update();
 
                 IRgbColor pRGBColor = (IRgbColor) IOF.Create("esriDisplay.RgbColor");
                 ISimpleFillSymbol simpFS = (ISimpleFillSymbol) IOF.Create("esriDisplay.SimpleFillSymbol");
-                IRow pRow = (IRow) IOF.Create("esriGeoDatabase.row");
 
                 pRUVR.HeadingCount = 1;
 
@@ -328,7 +305,7 @@ namespace GEOWEPPInterface1
 
                 for (int i = 0; i < rowCount; i++)
                 {
-                    pRow = pTable.GetRow(i);
+                    IRow pRow = pTable.GetRow(i);
 
                     // The value is turned into a string once and matched by exact string
                     // comparison, so "5" does not match "05" or "5.0".

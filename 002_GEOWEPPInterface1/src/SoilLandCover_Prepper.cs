@@ -80,7 +80,6 @@ namespace GEOWEPPInterface1
                 // relative name. That name only resolves if irrw is a workspace rooted at
                 // projFolder.
                 ASCII_To_Raster.atr(soilASCpath, projFolder + @"\RasterDataset\soilsmap.tif", "INTEGER");
-                soilrstDS =  (IRasterDataset)OJF.Create("esriGeoDatabase.RasterDataset");
                 soilrstDS = irrw.OpenRasterDataset(@"RasterDataset\soilsmap.tif");
                 soilrstToAdd = (IRasterLayer)OJF.Create("esriCarto.RasterLayer");
                 soilrstToAdd.CreateFromDataset(soilrstDS);
@@ -95,7 +94,6 @@ namespace GEOWEPPInterface1
                 DefaultDescriptionFile.noASCIILayer(DEMpath, "soilsmap.asc", projFolder);
                 ASCII_To_Raster.atr(projFolder+@"\soilsmap.asc", projFolder + @"\RasterDataset\soilsmap.tif","INTEGER");
                 DefaultDescriptionFile.noDescriptionFile(projFolder + @"\soilsmap.asc", "soilsmap.txt", projFolder);
-                soilrstDS = (IRasterDataset)OJF.Create("esriGeoDatabase.RasterDataset");
                 soilrstDS = irrw.OpenRasterDataset(@"RasterDataset\soilsmap.tif");
                 soilrstToAdd = (IRasterLayer)OJF.Create("esriCarto.RasterLayer");
                 soilrstToAdd.CreateFromDataset(soilrstDS);
@@ -144,7 +142,6 @@ namespace GEOWEPPInterface1
                 }
 
                 ASCII_To_Raster.atr(landcovASC, projFolder + @"\RasterDataset\landcov.tif", "INTEGER");
-                lcrstDS =  (IRasterDataset)OJF.Create("esriGeoDatabase.RasterDataset");
                 lcrstDS = irrw.OpenRasterDataset(@"RasterDataset\landcov.tif");
                 lcrstToAdd = (IRasterLayer)OJF.Create("esriCarto.RasterLayer");
                 lcrstToAdd.CreateFromDataset(lcrstDS);
@@ -161,7 +158,6 @@ namespace GEOWEPPInterface1
                 // DEM's header and size.
                 DefaultDescriptionFile.noASCIILayer(DEMpath, "landcov.asc", projFolder);
                 ASCII_To_Raster.atr(projFolder + @"\landcov.asc", projFolder + @"\RasterDataset\landcov.tif","INTEGER");
-                lcrstDS = (IRasterDataset)OJF.Create("esriGeoDatabase.RasterDataset");
                 DefaultDescriptionFile.noDescriptionFile(projFolder + @"\landcov.asc", "landcov.txt", projFolder);
                 lcrstDS = irrw.OpenRasterDataset(@"RasterDataset\landcov.tif");
                 lcrstToAdd = (IRasterLayer)OJF.Create("esriCarto.RasterLayer");

@@ -108,7 +108,6 @@ namespace GEOWEPPInterface1
                 IRasterWorkspace rWork = (IRasterWorkspace)wFac.OpenFromFile(project_location, 0);
                 //creating a IRasterLayer and initializing it
                 IRasterLayer rLayer = (IRasterLayer)appObjectFactory.Create("esriCarto.RasterLayer");
-                IRasterDataset rDataset = (IRasterDataset)appObjectFactory.Create("esriGeoDatabase.RasterDataset");
 
                 //the soilmap and the landcovmap prepper
                 SoilLandCover_Prepper getSoilLC = new SoilLandCover_Prepper();
@@ -122,9 +121,7 @@ namespace GEOWEPPInterface1
                 IRasterUniqueValueRenderer rLCRender = (IRasterUniqueValueRenderer)appObjectFactory.Create("esriCarto.RasterUniqueValueRenderer");
                 IRasterUniqueValueRenderer rSoilRender = (IRasterUniqueValueRenderer)appObjectFactory.Create("esriCarto.RasterUniqueValueRenderer");
 
-                //creating a map object and initializing it with one title.
-                IMap h2 = (IMap)appObjectFactory.Create("esriCarto.Map");
-                rDataset = (IRasterDataset)rWork.OpenRasterDataset("RasterDataset\\Network.tif");
+                IRasterDataset rDataset = rWork.OpenRasterDataset("RasterDataset\\Network.tif");
                 rLayer.CreateFromDataset(rDataset);
                 rLayer.Name = "Network.tif";
 

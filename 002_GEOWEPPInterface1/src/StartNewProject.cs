@@ -117,8 +117,6 @@ namespace GEOWEPPInterface1
                 //creating a IRasterLayer and initializing it
                 IRasterLayer rLayer = (IRasterLayer)appObjectFactory.Create("esriCarto.RasterLayer");
                 IRasterLayer rDEM = (IRasterLayer)appObjectFactory.Create("esriCarto.RasterLayer");
-                IRasterDataset rDataset = (IRasterDataset)appObjectFactory.Create("esriGeoDatabase.RasterDataset");
-                IRasterDataset rDEMDataset = (IRasterDataset)appObjectFactory.Create("esriGeoDatabase.RasterDataset");
 
                 //the soilmap and the landcovmap prepper. it just makes a raster out of teh ascii.
                 //the new values are retrieved and a file is written for that new file.
@@ -156,7 +154,7 @@ namespace GEOWEPPInterface1
 
                 // This opens DEM.tif whether or not the conversion above ran. It therefore relies
                 // on dem.asc having been written by tmpdem1Creator.createInput.
-                rDEMDataset = (IRasterDataset)rWork.OpenRasterDataset("RasterDataset\\DEM.tif");
+                IRasterDataset rDEMDataset = rWork.OpenRasterDataset("RasterDataset\\DEM.tif");
                 rDEM.CreateFromDataset(rDEMDataset);
                 rDEM.Name = "DEM";
                 // Added after soil and land cover so it draws above them, and before the network
@@ -166,11 +164,9 @@ namespace GEOWEPPInterface1
 
 
                 //the network.tif.
-                rDataset = (IRasterDataset)rWork.OpenRasterDataset("RasterDataset\\Network.tif");
+                IRasterDataset rDataset = rWork.OpenRasterDataset("RasterDataset\\Network.tif");
                 rLayer.CreateFromDataset(rDataset);
                 rLayer.Name = "Network.tif";
-                //creating a map object and initializing it with one title.
-                IMap h2 = (IMap)appObjectFactory.Create("esriCarto.Map");
 
 
                 //this is the render for the network files here. 

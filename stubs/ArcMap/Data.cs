@@ -74,9 +74,6 @@ namespace ESRI.ArcGIS.DataSourcesRaster
         public IRow GetRow(int oid) { return Rows[oid]; }
     }
 
-    public class RasterBand : Raster { }
-
-    [Guid("4C91D963-3390-11D2-8D25-0000F8780535")]
     public class RasterDatasetClass : IRasterDataset, IDataset
     {
         internal string Path;

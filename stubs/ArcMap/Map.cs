@@ -96,7 +96,7 @@ namespace ESRI.ArcGIS.Carto
     }
 
     /// <summary>A raster layer on the grid file of its dataset.</summary>
-    public class RasterLayerClass : IRasterLayer, IDataLayer2, ITable
+    public class RasterLayerClass : IRasterLayer, IDataLayer2
     {
         string name;
         IRasterRenderer renderer;
@@ -116,9 +116,6 @@ namespace ESRI.ArcGIS.Carto
         public bool Valid { get { return raster.Path != null && File.Exists(raster.Path); } }
         public IRasterRenderer Renderer { get { return renderer; } set { renderer = value; Map?.Changed(); } }
         public void Disconnect() { }
-        public int RowCount(object queryFilter) { return raster.RowCount(queryFilter); }
-        public int FindField(string field) { return raster.FindField(field); }
-        public IRow GetRow(int oid) { return raster.GetRow(oid); }
     }
 
     /// <summary>The layers of a map, the top one first.</summary>
@@ -193,10 +190,7 @@ namespace ESRI.ArcGIS.Framework
 
         static readonly Dictionary<string, Type> Classes = new Dictionary<string, Type>(StringComparer.OrdinalIgnoreCase)
         {
-            { "esriGeoDatabase.Raster", typeof(Raster) }, { "esriDataSourcesRaster.Raster", typeof(Raster) },
-            { "esriDataSourcesRaster.RasterBand", typeof(RasterBand) }, { "esriGeoDatabase.Row", typeof(Row) },
-            { "esriGeoDatabase.RasterDataset", typeof(RasterDatasetClass) }, { "esriCarto.RasterLayer", typeof(RasterLayerClass) },
-            { "esriCarto.RasterUniqueValueRenderer", typeof(RasterUniqueValueRenderer) }, { "esriCarto.Map", typeof(Map) },
+            { "esriCarto.RasterLayer", typeof(RasterLayerClass) }, { "esriCarto.RasterUniqueValueRenderer", typeof(RasterUniqueValueRenderer) },
             { "esriDisplay.RgbColor", typeof(RgbColor) }, { "esriDisplay.SimpleFillSymbol", typeof(SimpleFillSymbol) },
         };
 
