@@ -28,10 +28,9 @@ namespace GEOWEPPInterface1
             else
             {
                 System.Console.Out.WriteLine("entering else loop");
-                DeleteProjectFolder d = new DeleteProjectFolder(folderName);
-                DialogResult result3 = MessageBox.Show("Folder already exists.  Delete existing folder?", "folder exists..",
+                DialogResult result = MessageBox.Show("Folder already exists.  Delete existing folder?", "folder exists..",
                     MessageBoxButtons.YesNo);
-                if (result3 == DialogResult.Yes)
+                if (result == DialogResult.Yes)
                 {
                     //Delete existing Folder and Recreate Folder Anew
                     try
@@ -58,7 +57,7 @@ namespace GEOWEPPInterface1
                     }
 
                 }
-                else if (result3 == DialogResult.No)
+                else if (result == DialogResult.No)
                 {
                     System.Console.Out.WriteLine("exiting routine");
                     // The wait window is disposed only when the user answers No. On every other

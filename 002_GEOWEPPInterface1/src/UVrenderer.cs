@@ -23,7 +23,7 @@ namespace GEOWEPPInterface1
             
             int[] color = new int[3];
 
-            string[] lines = System.IO.File.ReadAllLines (@"" + legend_file);
+            string[] lines = System.IO.File.ReadAllLines (legend_file);
 
             // int.Parse throws unless class_to_render is integer text.
             int center_pixel = int.Parse(class_to_render);
@@ -72,7 +72,7 @@ namespace GEOWEPPInterface1
         {
             string label_to_render;
 
-            string[] lines = System.IO.File.ReadAllLines(@"" + legend_file);
+            string[] lines = System.IO.File.ReadAllLines(legend_file);
 
             for (int i = 0; i < lines.Length; i++)
             {
@@ -99,7 +99,7 @@ namespace GEOWEPPInterface1
         {
             string label_to_render;
 
-            string[] lines = System.IO.File.ReadAllLines(@"" + legend_file);
+            string[] lines = System.IO.File.ReadAllLines(legend_file);
 
             for (int i = 0; i < lines.Length; i++)
             {
@@ -124,7 +124,7 @@ namespace GEOWEPPInterface1
         public static int[] colorRenderer2(string class_to_render, string legend_file)
         {
             int[] color = new int[3];
-            string[] lines = System.IO.File.ReadAllLines(@"" + legend_file);
+            string[] lines = System.IO.File.ReadAllLines(legend_file);
             int inputValue = int.Parse(class_to_render);
             for (int i = 0; i < lines.Length; i++)
             {
@@ -159,7 +159,7 @@ namespace GEOWEPPInterface1
         public static int[] colorRendererSoilNoLegend(string class_to_render, string legend_file)
         {
             int[] color = new int[3];
-            string[] lines = System.IO.File.ReadAllLines(@"" + legend_file);
+            string[] lines = System.IO.File.ReadAllLines(legend_file);
             int inputValue = int.Parse(class_to_render);
             for (int i = 0; i < lines.Length; i++)
             {
@@ -200,7 +200,7 @@ namespace GEOWEPPInterface1
         {
             string label_to_render= "";
 
-            string[] lines = System.IO.File.ReadAllLines(@"" + legend_file);
+            string[] lines = System.IO.File.ReadAllLines(legend_file);
             int inputValue = int.Parse(class_to_render);
             for (int i = 0; i < lines.Length; i++)
             {

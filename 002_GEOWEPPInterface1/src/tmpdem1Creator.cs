@@ -29,12 +29,9 @@ namespace GEOWEPPInterface1
             try
             {
 
-                string demAscIIfile = DEM_ASCII_file;
-                string projectLocation = project_location;
-
                 // FormatDEMFile shows its own error and passes it on, so GWMeat does not run
                 // when dem.asc could not be written.
-                FormatDEMFile(demAscIIfile, projectLocation);
+                FormatDEMFile(DEM_ASCII_file, project_location);
 
 
 
@@ -71,7 +68,7 @@ namespace GEOWEPPInterface1
                 {
                     // Keeps the header keyword and replaces only the value. For example,
                     // "NODATA_value -1E+30" becomes "NODATA_value    -9999".
-                    content[5] = content[5].Split(new char[] { ' ' }, StringSplitOptions.RemoveEmptyEntries).ToArray()[0] + "    -9999";
+                    content[5] = content[5].Split(new char[] { ' ' }, StringSplitOptions.RemoveEmptyEntries)[0] + "    -9999";
                 }
 
 
@@ -91,7 +88,7 @@ namespace GEOWEPPInterface1
                 {
                     tempcontent = content[i + 6];
                     content[i + 6] = "";
-                    linecontent = tempcontent.Split(new char[] { ' ' }, StringSplitOptions.RemoveEmptyEntries).ToArray();
+                    linecontent = tempcontent.Split(new char[] { ' ' }, StringSplitOptions.RemoveEmptyEntries);
                     for (int j = 0; j < cols; j++)
                     {
                         // Any cell containing E or e becomes -9999, including a valid elevation
@@ -128,7 +125,7 @@ namespace GEOWEPPInterface1
         /// </summary>
         private static string GetFirstSixLineValue(string line)
         {
-            var content = line.Split(new char[] { ' ' }, StringSplitOptions.RemoveEmptyEntries).ToArray();
+            var content = line.Split(new char[] { ' ' }, StringSplitOptions.RemoveEmptyEntries);
             return content[1];
         }
     }
