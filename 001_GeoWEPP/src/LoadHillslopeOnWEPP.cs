@@ -26,7 +26,6 @@ namespace GeoWEPP
 
             try
             {
-                IMxDocument mxDoc = ArcMap.Document;
                 //Get the current view from the application and cast it to IActiveView 
                 IMxApplication pApp = ArcMap.Application as IMxApplication;
 

@@ -29,7 +29,6 @@ namespace GeoWEPP
             try
             {
                 IMxDocument mxDoc = ArcMap.Document;
-                IMap pMap = mxDoc.FocusMap;
                 
                 //Get the current view from the application and cast it to IActiveView 
                 IMxApplication pApp = (IMxApplication)ArcMap.Application;
@@ -38,8 +37,6 @@ namespace GeoWEPP
                 IPoint pPoint = pApp.Display.DisplayTransformation.ToMapPoint(arg.X, arg.Y);
                 double x = pPoint.X;
                 double y = pPoint.Y;
-
-                string climateFileName = WorkingDirectory.WorkingDir + "useclimate.txt";
 
                 string netfulAscFile = Path.Combine(WorkingDirectory.WorkingDir, "netful.asc");
                 string subwtaAscFile = WorkingDirectory.WorkingDir + @"\subwta.asc";

@@ -71,11 +71,11 @@ namespace GeoWEPP
                 {
                     // In rerun mode the value and unit flag go to the task manager as two lines of
                     // newtvalue.txt, not on the command line.
-                    string newTValuTExtFile = WorkingDirectory.WorkingDir + @"\newtvalue.txt";
-                    modMiscProgs.CreateFile(newTValuTExtFile);
+                    string newTValueTextFile = WorkingDirectory.WorkingDir + @"\newtvalue.txt";
+                    modMiscProgs.CreateFile(newTValueTextFile);
 
                     string[] fileCollection = { TValue.ToString(), UseEngUnitCB.Checked.ToString() };
-                    modMiscProgs.FileWriter(newTValuTExtFile, fileCollection);
+                    modMiscProgs.FileWriter(newTValueTextFile, fileCollection);
 
                     string[] commandCollection = { WorkingDirectory.WorkingDir + @"\", "RerunWEPP" };
                     modMiscProgs.RunGWTaskManager(commandCollection);
@@ -113,7 +113,7 @@ namespace GeoWEPP
                         thy_txt.Text = "0.";
 
                     double gThy = Convert.ToDouble(thy_txt.Text);
-                    double gTay = Convert.ToDouble(gThy * 0.446);
+                    double gTay = gThy * 0.446;
                     tay_txt.Text = gTay.ToString();
                 }
             }
@@ -137,7 +137,7 @@ namespace GeoWEPP
                     double gTay = Convert.ToDouble(tay_txt.Text);
                     // Example: 0.446 × 2.240 = 0.99904, so a round trip does not return exactly
                     // 1.0.
-                    double gThy = Convert.ToDouble(gTay * 2.240);
+                    double gThy = gTay * 2.240;
                     thy_txt.Text = gThy.ToString();
                 }
             }

@@ -112,8 +112,6 @@ namespace GeoWEPP.Modules
 
                 string f_offsite = null;
                 string f_onsite = null;
-                string d_offsite = null;
-                string d_onsite = null;
                 string s_offsite = null;
                 string s_onsite = null;
 
@@ -135,10 +133,7 @@ namespace GeoWEPP.Modules
                         h_offsite = sr.ReadLine();
 
                         // In the watershed-accept case the file holds four paths in the order
-                        // onsite, offsite, onsite, offsite. The two onsite lines also give the d_
-                        // names, taken as the last path segment plus ".tif".
-                        d_onsite = f_onsite.Substring(f_onsite.LastIndexOf("\\") + 1) + ".tif";
-                        d_offsite = h_onsite.Substring(h_onsite.LastIndexOf("\\") + 1) + ".tif";
+                        // onsite, offsite, onsite, offsite.
                     }
                     else
                     {
@@ -227,20 +222,18 @@ namespace GeoWEPP.Modules
 
         public void DeleteRasterLayerAndDataset(string LayerName, IMap inMap)
         {
-            IMap myMap = inMap;
-            string myLayerName = LayerName;
             string myRasterDataset = null;
 
             // The layer is removed only when its name is unique. When it is, the dataset name
             // comes from the layer's file path rather than its display name, since the two can
             // differ.
-            if (CheckLayerUnique(LayerName, myMap))
+            if (CheckLayerUnique(LayerName, inMap))
             {
-                IRasterLayer myRasterLayer = GetRasterLayer(myLayerName, myMap);
+                IRasterLayer myRasterLayer = GetRasterLayer(LayerName, inMap);
                 myRasterDataset = Path.GetFileName(myRasterLayer.FilePath);
                 // The layer is removed from the map and then disconnected, so that its data source
                 // can be deleted in the next step.
-                myMap.DeleteLayer(myRasterLayer);
+                inMap.DeleteLayer(myRasterLayer);
                 UnlockDataset(myRasterLayer);
             }
             // With no unique layer, deletion falls back to a dataset named like the layer. This is

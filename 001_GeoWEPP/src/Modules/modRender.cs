@@ -50,7 +50,7 @@ namespace GeoWEPP.Modules
                     // Each colour is stored as "R G B" separated by single spaces, so splitting
                     // gives exactly three parts. A row whose Value is not 1 to 10 keeps a null
                     // colour, and Split then throws here.
-                    string[] sRGB = sColorValueAndLabel[i, 0].Split(' ').ToArray();
+                    string[] sRGB = sColorValueAndLabel[i, 0].Split(' ');
                     for (int j = 0; j < 3; j++)
                         iColorValue[i, j] = Convert.ToInt32(sRGB[j]);
                     sLabel[i] = sColorValueAndLabel[i, 1];
