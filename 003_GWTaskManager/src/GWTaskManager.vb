@@ -649,10 +649,10 @@ ChCSubError:
             If NewTValue = 0.001 Then NewTValue = 0 'This is a hack to be VBFLow independant, other wise VB will use engineering notation app. to numbers that are really small
             Dim curTVal As Single = NewTValue
             Dim FlowPath As String
-            Dim DNEfile As String
+            Dim DestFile As String
             Dim WEPPFL As String
             Dim Flag As Boolean = True
-            Dim DumName As String = "No"
+            Dim OnsitePath As String = "No"
             FlowPath = WorkingDir + "flowpath.arc"
             If System.IO.File.Exists(FlowPath) Then
                 WEPPFL = WorkingDir + "weppfloss.asc"
@@ -665,8 +665,8 @@ ChCSubError:
                     Dim Response As String = InputBox(msg, Title, DefaultData)
                     Response = Replace(Response, " ", "_")
                     If Response.Length < 14 Then
-                        DumName = WorkingDir + Response
-                        Flag = FolderExists(DumName)
+                        OnsitePath = WorkingDir + Response
+                        Flag = FolderExists(OnsitePath)
                     Else
                         MsgBox("Name exceeds 13 characters. Please specify a different name.", MsgBoxStyle.OkOnly, "Name Too Long")
                     End If
@@ -678,9 +678,9 @@ ChCSubError:
             End If
             FlowPath = WorkingDir + "wepploss.arc"
             Flag = True
-            Dim HillName As String = "No"
+            Dim OffsitePath As String = "No"
             If System.IO.File.Exists(FlowPath) Then
-                DNEfile = WorkingDir + "wepploss.asc"
+                DestFile = WorkingDir + "wepploss.asc"
                 msg = "Please specify a name for the Offsite Assessment."
                 Do While Flag = True
                     Dim Title As String = "Offsite Assessment Name"
@@ -689,21 +689,21 @@ ChCSubError:
                     Dim Response As String = InputBox(msg, Title, DefaultData)
                     Response = Replace(Response, " ", "_")
                     If Response.Length < 14 Then
-                        HillName = WorkingDir + Response
-                        Flag = FolderExists(HillName)
+                        OffsitePath = WorkingDir + Response
+                        Flag = FolderExists(OffsitePath)
                     Else
                         MsgBox("Name exceeds 13 characters. Please specify a different name.", MsgBoxStyle.OkOnly, "Name Too Long")
                     End If
                     msg = "File Exists. Please specify a different name for the Offsite Assessment."
                 Loop
-                ConvertToTValue(DNEfile, FlowPath, curTVal, UseEng)
+                ConvertToTValue(DestFile, FlowPath, curTVal, UseEng)
             End If
             If System.IO.File.Exists(WorkingDir + "gridnames.txt") Then
                 System.IO.File.Delete(WorkingDir + "gridnames.txt")
             End If
             Dim gnsw As System.IO.StreamWriter = System.IO.File.CreateText(WorkingDir + "gridnames.txt")
-            gnsw.WriteLine(DumName)
-            gnsw.WriteLine(HillName)
+            gnsw.WriteLine(OnsitePath)
+            gnsw.WriteLine(OffsitePath)
             gnsw.Close()
         Catch ex As Exception
             MsgBox("An Error has occured. Error code: NTValErr" + ControlChars.NewLine + ex.Message, MsgBoxStyle.OkOnly, "GWTaskManager Error")
@@ -717,10 +717,6 @@ ChCSubError:
     ''' </summary>
     Public Sub AcceptWatershed(ByVal WorkingDir As String, ByVal Onsite As String, ByVal Offsite As String, ByVal ReRun As Boolean)
         Try
-            Dim DumName As String = "No"
-            Dim HillName As String = "No"
-            Dim loNewFile As String = "No"
-            Dim hiNewFile As String = "No"
             If Not System.IO.Directory.Exists(WorkingDir + "Reports") Then
                 System.IO.Directory.CreateDirectory(WorkingDir + "\Reports")
             End If
@@ -812,33 +808,33 @@ ChCSubError:
     Public Sub AcceptWatershed2(ByVal WorkingDir As String, ByVal Onsite As String, ByVal Offsite As String, ByVal ReRun As Boolean)
         Try
             Dim Msg As String
-            Dim DumName As String = ""    'this is a variable used to get Name (note RasterDataset)
+            Dim AssessmentName As String = ""    'this is a variable used to get Name (note RasterDataset)
             Dim RasterData As String = "RasterDataset"
             Dim AbsSLDif As String = "No"
-            Dim HillName As String = "No"
+            Dim OffsitePath As String = "No"
             Dim AbsSYDif As String = "No"
-            Dim hiNewFile As String = "No"
+            Dim OnsitePath As String = "No"
             Dim Flag As Boolean
             If System.IO.File.Exists(WorkingDir + "absFLoss.asc") Or System.IO.File.Exists(WorkingDir + "absLoss.asc") Then
                 MsgBox("All layer names must be different. Max of 13 characters!")
 
                 ' The tolerable value and unit flag come from newtvalue.txt when the add-in left one
                 ' for a rerun; otherwise T is 1 in metric units.
-                Dim I As Single = 1
+                Dim TValue As Single = 1
                 Dim UseEng As String = "False"
                 If System.IO.File.Exists(WorkingDir + "newtvalue.txt") Then
                     Dim NewT() As String = System.IO.File.ReadAllLines(WorkingDir + "newtvalue.txt")
-                    I = NewT(0)
+                    TValue = NewT(0)
                     UseEng = NewT(1)
                 End If
 
                 Dim BasicName As String
                 Dim FlowPath As String
                 Dim AddTitle As String
-                Dim DNEfile As String
+                Dim DestFile As String
 
                 FlowPath = WorkingDir + "flowpath.arc"
-                hiNewFile = "No"
+                OnsitePath = "No"
                 Dim dumTime As Date = Date.Now
                 ' Example: 2:45 PM becomes "2h45", which is used in the AbsSL and AbsSY names.
                 Dim shortDumTime As String = dumTime.ToShortTimeString
@@ -850,7 +846,7 @@ ChCSubError:
 
                     AbsSLDif = WorkingDir + RasterData + "\AbsSL(" + shortDumTime + ")"
 
-                    DNEfile = WorkingDir + "weppfloss.asc"
+                    DestFile = WorkingDir + "weppfloss.asc"
                     Dim title As String
                     Dim DefaultData As String
 
@@ -859,27 +855,27 @@ ChCSubError:
                     Do While Flag = True
                         title = "Onsite Assessment Name"
                         DefaultData = Onsite
-                        DumName = InputBox(Msg, title, DefaultData)
+                        AssessmentName = InputBox(Msg, title, DefaultData)
 
                         ' A cancelled InputBox returns an empty string. Comparing a String with
                         ' Nothing in VB treats Nothing as empty, so the prompt repeats until some
                         ' text is given.
-                        Do While DumName = Nothing
+                        Do While AssessmentName = Nothing
                             Msg = "Onsite assessment name cannot be null or canncelled" + ControlChars.NewLine + "Please specify a name for the Onsite Assessment.  No Spaces or commas."
-                            DumName = InputBox(Msg, title, DefaultData)
+                            AssessmentName = InputBox(Msg, title, DefaultData)
                         Loop
-                        DumName = Replace(DumName, " ", "_") : DumName = Replace(DumName, ",", "_")
-                        If DumName.Length < 14 Then
-                            hiNewFile = WorkingDir + RasterData + "\" + DumName
-                            Flag = FolderExists(hiNewFile)
+                        AssessmentName = Replace(AssessmentName, " ", "_") : AssessmentName = Replace(AssessmentName, ",", "_")
+                        If AssessmentName.Length < 14 Then
+                            OnsitePath = WorkingDir + RasterData + "\" + AssessmentName
+                            Flag = FolderExists(OnsitePath)
                         Else
                             MsgBox("Name exceeds 13 characters. Please specify a different name.", MsgBoxStyle.OkOnly, "Name Too Long")
                         End If
                         Msg = "File exists." + ControlChars.NewLine + "Please specify a different name for the Onsite Assessment."
                     Loop
 
-                    ConvertToTValue(DNEfile, FlowPath, I, UseEng)
-                    BasicName = WorkingDir + "Reports\" + DumName + "_summary.txt"
+                    ConvertToTValue(DestFile, FlowPath, TValue, UseEng)
+                    BasicName = WorkingDir + "Reports\" + AssessmentName + "_summary.txt"
                     AddTitle = WorkingDir + "summary.txt"
                     ' The onsite summary is a straight copy of summary.txt under the chosen name.
                     FileCopy(AddTitle, BasicName)
@@ -888,7 +884,7 @@ ChCSubError:
                 Flag = True
                 FlowPath = WorkingDir + "watershed.arc"
                 If System.IO.File.Exists(FlowPath) Then
-                    DNEfile = WorkingDir + "wepploss.asc"
+                    DestFile = WorkingDir + "wepploss.asc"
 
                     AbsSYDif = WorkingDir + RasterData + "\AbsSY(" + shortDumTime + ")"
 
@@ -896,24 +892,24 @@ ChCSubError:
                     Do While Flag = True
                         Dim title As String = "Offsite Assessment Name"
                         Dim DefaultData As String = Offsite
-                        DumName = InputBox(Msg, title, DefaultData)
+                        AssessmentName = InputBox(Msg, title, DefaultData)
 
-                        Do While DumName = Nothing
+                        Do While AssessmentName = Nothing
                             Msg = "Offsite assessment name cannot be null or canncelled" + ControlChars.NewLine + "Please specify a name for the Onsite Assessment.  No Spaces or commas."
-                            DumName = InputBox(Msg, title, DefaultData)
+                            AssessmentName = InputBox(Msg, title, DefaultData)
                         Loop
 
-                        DumName = Replace(DumName, " ", "_") : DumName = Replace(DumName, ",", "_")
-                        If DumName.Length < 14 Then
-                            HillName = WorkingDir + RasterData + "\" + DumName
-                            Flag = FolderExists(HillName)
+                        AssessmentName = Replace(AssessmentName, " ", "_") : AssessmentName = Replace(AssessmentName, ",", "_")
+                        If AssessmentName.Length < 14 Then
+                            OffsitePath = WorkingDir + RasterData + "\" + AssessmentName
+                            Flag = FolderExists(OffsitePath)
                         Else
                             MsgBox("Name exceeds 13 characters. Please specify a different name.", MsgBoxStyle.OkOnly, "Name Too Long")
                         End If
                         Msg = "File exists." + ControlChars.NewLine + "Please specify a different name for the Offsite Assessment."
                     Loop
 
-                    ConvertToTValue(DNEfile, FlowPath, I, UseEng)
+                    ConvertToTValue(DestFile, FlowPath, TValue, UseEng)
                     FlowPath = WorkingDir + "ww2output.txt"
 
                     If System.IO.File.Exists(FlowPath) Then
@@ -921,7 +917,7 @@ ChCSubError:
                         Dim ww2output As StreamReader = System.IO.File.OpenText(FlowPath)
                         Dim ww2line As String
                         Dim J As Integer = 0
-                        BasicName = WorkingDir + "Reports\" + DumName + "_summary.txt"
+                        BasicName = WorkingDir + "Reports\" + AssessmentName + "_summary.txt"
                         Dim newsummary As System.IO.StreamWriter = System.IO.File.CreateText(BasicName)
                         Dim FlagSummary As Boolean = False
                         ' Only the lines after the "AVERAGE ANNUAL VALUES FOR WATERSHED" header
@@ -943,17 +939,17 @@ ChCSubError:
                     End If
                 End If
 
-                ' At this point DumName holds the offsite name when watershed.arc existed and the
-                ' onsite name otherwise. The return period and event reports take that name.
+                ' At this point AssessmentName holds the offsite name when watershed.arc existed and
+                ' the onsite name otherwise. The return period and event reports take that name.
                 FlowPath = WorkingDir + "return_periods.txt"
                 If System.IO.File.Exists(FlowPath) Then
-                    BasicName = WorkingDir + "Reports\" + DumName + "_return_periods.txt"
+                    BasicName = WorkingDir + "Reports\" + AssessmentName + "_return_periods.txt"
                     FileCopy(FlowPath, BasicName)
                 End If
 
                 FlowPath = WorkingDir + "ww2events.txt"
                 If System.IO.File.Exists(FlowPath) Then
-                    BasicName = WorkingDir + "Reports\" + DumName + "_events.txt"
+                    BasicName = WorkingDir + "Reports\" + AssessmentName + "_events.txt"
                     FileCopy(FlowPath, BasicName)
                 End If
 
@@ -963,9 +959,9 @@ ChCSubError:
                 ' "No" marks an entry that was not produced.
                 Dim ntCfile As System.IO.StreamWriter = System.IO.File.CreateText(ngnfile)
                 ntCfile.WriteLine(AbsSLDif)
-                ntCfile.WriteLine(hiNewFile)
+                ntCfile.WriteLine(OnsitePath)
                 ntCfile.WriteLine(AbsSYDif)
-                ntCfile.WriteLine(HillName)
+                ntCfile.WriteLine(OffsitePath)
                 ntCfile.Close()
             End If
         Catch ex As Exception
@@ -1003,13 +999,11 @@ ChCSubError:
             batwriter.WriteLine("Exit")
             batwriter.WriteLine("@cls")
             batwriter.Close()
-            Dim DumString As String
             ChDir(WorkingDir)
             Dim mProcessInfo As New ProcessStartInfo
             ' The trailing backslash is removed for WorkingDirectory, so WorkingDir must end with
             ' one.
-            DumString = WorkingDir.Remove(WorkingDir.Length - 1, 1)
-            mProcessInfo.WorkingDirectory = DumString
+            mProcessInfo.WorkingDirectory = WorkingDir.Remove(WorkingDir.Length - 1, 1)
             mProcessInfo.FileName = "cmd.exe"
             mProcessInfo.Arguments = "/c network.bat"
             Dim myprocess As System.Diagnostics.Process = System.Diagnostics.Process.Start(mProcessInfo)
@@ -1146,17 +1140,17 @@ ChCSubError:
             Next
             sr.Close()
             Nrows = Trim(Replace(Nrows, "nrows", ""))
-            Dim Nocols As Integer = CInt(Nrows) + 6
-            Dim Temp(Nocols) As String
+            Dim NLines As Integer = CInt(Nrows) + 6
+            Dim Temp(NLines) As String
             Dim Asr As StreamReader = File.OpenText(OnsiteFile)
-            For I = 0 To Nocols - 1
+            For I = 0 To NLines - 1
                 Temp(I) = Asr.ReadLine
                 If I = 3 Then Temp(I) = Nyll
             Next
             Asr.Close()
             File.Delete(OnsiteFile)
             Dim Asw As StreamWriter = File.CreateText(OnsiteFile)
-            For I = 0 To Nocols - 1
+            For I = 0 To NLines - 1
                 Asw.WriteLine(Temp(I))
             Next
             Asw.Close()
@@ -1397,7 +1391,7 @@ FldBye:
             Myinfo += "Land Management: " + Management + ControlChars.NewLine
             Myinfo += "Soil: " + Soil
 
-            Dim response As Integer = MsgBox(Myinfo, MsgBoxStyle.OkOnly, "Selected Hill Parameters")
+            MsgBox(Myinfo, MsgBoxStyle.OkOnly, "Selected Hill Parameters")
 
         Catch ex As Exception
             MsgBox("An error has occured. Error code: HillSloInfoErr" + ControlChars.NewLine + ex.Message, MsgBoxStyle.OkOnly, "GWTaskManager Error")
@@ -1501,11 +1495,11 @@ FldBye:
                     vsub = outpara + cellsize
                 End If
             Next
-            Dim BooTem As Integer = 0
+            Dim CellValue As Integer = 0
 
-            BooTem = GRID(zy, zx)
+            CellValue = GRID(zy, zx)
             'Is the selected point on the channel?  Not all channel cells have a value of 1.  Channel cells upstream from simulated channel cell have values of 4.  These are unsimulated channels that do not drain to simulated channel grid.
-            If BooTem = 1 Then
+            If CellValue = 1 Then
                 'Is the selected point a source (need flow direction grid) or confluence?
                 Dim flowvec As String = WorkingDir + "flovec.arc"
 
