@@ -21,7 +21,7 @@ namespace GEOWEPPInterface1
         //Shows ArcMap and saves the project document
         public static IApplication makeAppObject(string projName, IDocument doc)
         {
-            var arcMap = (IApplication) doc.Parent;
+            var arcMap = doc.Parent;
             arcMap.Visible = true;
             // The second argument false means this is a save-as, not a copy. For example, "Basin"
             // is saved as "Basin_GeoWEPP_Project.mxd".

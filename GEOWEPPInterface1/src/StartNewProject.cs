@@ -20,7 +20,7 @@ namespace GEOWEPPInterface1
     class StartNewProject
     {
         private string soilASC, landcovASC, DEMpath, soilDesc, landcovDesc, soilDB, landcovDB;
-        private string project, utmzone, soilLegend, landcovLegend;
+        private string project, soilLegend, landcovLegend;
 
 
         /*Well, the user decides what load up the parameters for the 
@@ -49,7 +49,6 @@ namespace GEOWEPPInterface1
             // The project name is joined to projects_path with no separator. The same folder holds
             // the map document created below.
             project = GUIdirectories.projects_path + projectName;
-            utmzone = "\\utmzone.txt";
             // Unlike the demo's legend names, these are full paths inside the project folder.
             soilLegend = project + "\\SoilColorsRenderer.txt";
             landcovLegend = project + "\\defaultLCrenderInfo.txt";

@@ -62,9 +62,9 @@ namespace GeoWEPP.Modules
 
                     // GeoWEPPDirInfo.txt sits beside the .mxd file. It is read again on every
                     // access, so edits to it take effect at once.
-                    string ArcGIS_DefaultWkspPath = Path.Combine(Path.GetDirectoryName(docinfo.Path), "GeoWEPPDirInfo.txt");
+                    string DirInfoFile = Path.Combine(Path.GetDirectoryName(docinfo.Path), "GeoWEPPDirInfo.txt");
 
-                    string[] Info = System.IO.File.ReadAllLines(ArcGIS_DefaultWkspPath);
+                    string[] Info = System.IO.File.ReadAllLines(DirInfoFile);
                     // Empty lines are removed first, so the line numbers below count only
                     // non-empty lines.
                     Info = Info.Where(val => !string.IsNullOrEmpty(val)).ToArray();
@@ -91,9 +91,9 @@ namespace GeoWEPP.Modules
                     IMapDocument m_ArcMapDocument = ArcMap.Document as IMapDocument;
                     IDocumentInfo2 docinfo = m_ArcMapDocument as IDocumentInfo2;
 
-                    string ArcGIS_DefaultWkspPath = Path.Combine(Path.GetDirectoryName(docinfo.Path), "GeoWEPPDirInfo.txt");
+                    string DirInfoFile = Path.Combine(Path.GetDirectoryName(docinfo.Path), "GeoWEPPDirInfo.txt");
 
-                    string[] Info = File.ReadAllLines(ArcGIS_DefaultWkspPath);
+                    string[] Info = File.ReadAllLines(DirInfoFile);
                     Info = Info.Where(val => !string.IsNullOrEmpty(val)).ToArray();
                     // If the file has fewer than four non-empty lines, the result is null. The
                     // error message is the same text used for GeoWEPPDir.
